@@ -2,17 +2,17 @@ Imports System.Runtime.InteropServices
 
 Imports System.Collections.ObjectModel
 
-Imports PBU.Framework
-Imports PBU.Framework.Text
-Imports PBU.Framework.ProgramOptions
+Imports VALRETIA.Framework
+Imports VALRETIA.Framework.Text
+Imports VALRETIA.Framework.ProgramOptions
 
-Imports SolidEdgeFramework_PBU
+Imports SolidEdgeFramework_VALRETIA
 
 Imports PBUTool
 Imports PBUTool.PBUToolInterfaces1
 
 
-Public Class PBUTool
+Public Class VALRETIATool
     Implements IPBUTool
 
     Private Structure strucEnvCommands
@@ -28,7 +28,7 @@ Public Class PBUTool
     Private _CommandsUnlocked As Boolean = False
     Private _HelpFile As String = ""
 
-    Private WithEvents m_EdgeAppEvents As SolidEdgeFramework_PBU.ISEApplicationEvents_Event
+    Private WithEvents m_EdgeAppEvents As SolidEdgeFramework_VALRETIA.ISEApplicationEvents_Event
     Private _CommandTexts As String = Nothing
     Private _culture As String = ""
 
@@ -40,19 +40,19 @@ Public Class PBUTool
 
     Friend Shared ReadOnly Property MyNls As NLS
         Get
-            Return (PBUTool._Nls)
+            Return (VALRETIATool._Nls)
         End Get
     End Property
 
     Friend Shared ReadOnly Property ToolOptions As MyProgramOptions
         Get
-            Return (PBUTool._ToolOptions)
+            Return (VALRETIATool._ToolOptions)
         End Get
     End Property
 
 #Region "Implement IPBUTool Interface"
 
-    Private _SEApplication As SolidEdgeFramework_PBU.Application
+    Private _SEApplication As SolidEdgeFramework_VALRETIA.Application
 
     Public Function InitializeTool(Language As String, ByRef SEApplication As Object) As Boolean _
                                     Implements PBUToolInterfaces1.IPBUTool.InitializeTool
@@ -79,7 +79,7 @@ Public Class PBUTool
         g_Logging = New Log_Helper(logger)
 
         ' Connect to Solid Edge.
-        _SEApplication = TryCast(SEApplication, SolidEdgeFramework_PBU.Application)
+        _SEApplication = TryCast(SEApplication, SolidEdgeFramework_VALRETIA.Application)
         g_SEApp = _SEApplication
 
         ' With no application object the tool is being run from an options list, so commands are
@@ -289,7 +289,7 @@ Public Class PBUTool
 
 #End Region
 
-    Private Function CheckSEVersion(Application As SolidEdgeFramework_PBU.Application, TestVersion As Integer) As Boolean
+    Private Function CheckSEVersion(Application As SolidEdgeFramework_VALRETIA.Application, TestVersion As Integer) As Boolean
         Dim SEversion() As String
 
         CheckSEVersion = False
@@ -356,12 +356,12 @@ Public Class PBUTool
     Private Sub AppEvents_BeforeDocumentSave(ByVal theDocument As Object) _
         Handles m_EdgeAppEvents.BeforeDocumentSave
 
-        Dim doc As SolidEdgeFramework_PBU.SolidEdgeDocument = TryCast(theDocument, SolidEdgeFramework_PBU.SolidEdgeDocument)
+        Dim doc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument = TryCast(theDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)
 
 
         If doc IsNot Nothing Then
             g_Logging.WriteLog("EVNT", 1, 0, _
-                               "BeforeDocumentSave  " + CType(theDocument, SolidEdgeFramework_PBU.SolidEdgeDocument).Name)
+                               "BeforeDocumentSave  " + CType(theDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument).Name)
             ' A different file name starts a new first-save cycle. AfterDocumentSave ends it, and
             ' AfterDocChange resets it on switching documents.
             If doc.Name <> LastFilename Then
@@ -386,7 +386,7 @@ Public Class PBUTool
     Private Sub AppEvents_AfterDocumentSave(ByVal theDocument As Object) _
         Handles m_EdgeAppEvents.AfterDocumentSave
 
-        Dim doc As SolidEdgeFramework_PBU.SolidEdgeDocument = TryCast(theDocument, SolidEdgeFramework_PBU.SolidEdgeDocument)
+        Dim doc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument = TryCast(theDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)
 
         If doc Is Nothing Then Exit Sub
 
@@ -405,20 +405,20 @@ Public Class PBUTool
     Private Sub AppEvents_AfterNewDocumentOpen(ByVal theDocument As Object) _
         Handles m_EdgeAppEvents.AfterNewDocumentOpen
 
-        Dim doc As SolidEdgeFramework_PBU.SolidEdgeDocument
+        Dim doc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument
 
         If theDocument Is Nothing Then Exit Sub
 
-        doc = TryCast(theDocument, SolidEdgeFramework_PBU.SolidEdgeDocument)
+        doc = TryCast(theDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)
 
         g_Logging.WriteLog("EVNT", 1, 0, _
                            "AfterNewDocumentOpen " + doc.Name)
         ' Only ordered and synchronous part and sheet metal documents get properties and variables
         ' set on creation.
-        If doc.Type = SolidEdgeFramework_PBU.DocumentTypeConstants.igPartDocument Or _
-            doc.Type = SolidEdgeFramework_PBU.DocumentTypeConstants.igSheetMetalDocument Or _
-            doc.Type = SolidEdgeFramework_PBU.DocumentTypeConstants.igSyncPartDocument Or _
-            doc.Type = SolidEdgeFramework_PBU.DocumentTypeConstants.igSyncSheetMetalDocument Then
+        If doc.Type = SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igPartDocument Or _
+            doc.Type = SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igSheetMetalDocument Or _
+            doc.Type = SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igSyncPartDocument Or _
+            doc.Type = SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igSyncSheetMetalDocument Then
 
             SetPropertiesAndVariablesDoc(doc, True)
         End If
@@ -431,7 +431,7 @@ Public Class PBUTool
     Private Sub AppEvents_BeforeDocumentPrint(ByVal theDocument As Object, ByVal DC As Integer, ByRef MtoDC As Double, ByRef Rect As Integer) _
         Handles m_EdgeAppEvents.BeforeDocumentPrint
 
-        Dim doc As SolidEdgeFramework_PBU.SolidEdgeDocument = TryCast(theDocument, SolidEdgeFramework_PBU.SolidEdgeDocument)
+        Dim doc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument = TryCast(theDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)
 
         If theDocument Is Nothing Then Exit Sub
 
@@ -451,13 +451,13 @@ Public Class PBUTool
         Handles m_EdgeAppEvents.AfterCommandRun
 
 
-        Dim doc As SolidEdgeFramework_PBU.SolidEdgeDocument
+        Dim doc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument
 
         If _SEApplication Is Nothing Then Exit Sub
         ' ActiveDocument is only read when at least one document is open.
         If _SEApplication.Documents.Count = 0 Then Exit Sub
 
-        doc = TryCast(_SEApplication.ActiveDocument, SolidEdgeFramework_PBU.SolidEdgeDocument)
+        doc = TryCast(_SEApplication.ActiveDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)
 
         ' Each command handled here has a matching case in BeforeCommandRun that set the same flag
         ' to True. Resetting it after the command limits the dialog flag to the duration of that
@@ -528,12 +528,12 @@ Public Class PBUTool
     Private Sub AppEvents_BeforeCommandRun(ByVal theCommandID As Long) _
     Handles m_EdgeAppEvents.BeforeCommandRun
 
-        Dim doc As SolidEdgeFramework_PBU.SolidEdgeDocument
+        Dim doc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument
 
         If _SEApplication Is Nothing Then Exit Sub
         If _SEApplication.Documents.Count = 0 Then Exit Sub
 
-        doc = TryCast(_SEApplication.ActiveDocument, SolidEdgeFramework_PBU.SolidEdgeDocument)
+        doc = TryCast(_SEApplication.ActiveDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)
 
         Select Case theCommandID
 
@@ -636,9 +636,9 @@ Public Class PBUTool
     Private Sub AppEvents_AfterDocChange(ByVal theDocument As Object) _
     Handles m_EdgeAppEvents.AfterActiveDocumentChange
 
-        Dim doc As SolidEdgeFramework_PBU.SolidEdgeDocument
+        Dim doc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument
 
-        doc = TryCast(theDocument, SolidEdgeFramework_PBU.SolidEdgeDocument)
+        doc = TryCast(theDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)
 
         If theDocument Is Nothing Then Exit Sub
         ' A document without a path has never been saved, so its next save counts as the first
@@ -651,9 +651,9 @@ Public Class PBUTool
     Private Sub AppEvents_AfterDocOpen(ByVal theDocument As Object) _
     Handles m_EdgeAppEvents.AfterDocumentOpen
 
-        Dim doc As SolidEdgeFramework_PBU.SolidEdgeDocument
+        Dim doc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument
 
-        doc = TryCast(theDocument, SolidEdgeFramework_PBU.SolidEdgeDocument)
+        doc = TryCast(theDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)
 
         If theDocument Is Nothing Then Exit Sub
         ' Runs only while one of the commands flagged in BeforeCommandRun is active. The flag is

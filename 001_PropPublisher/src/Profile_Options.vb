@@ -1,6 +1,6 @@
-Imports PBU.Framework.Profile.PAPFileEntry
+Imports VALRETIA.Framework.Profile.PAPFileEntry
 Imports System.IO
-Imports PBU.SolidEdge
+Imports VALRETIA.SolidEdge
 
 Module ToolBase
     ' SE release this tool was done in
@@ -29,7 +29,7 @@ Module ToolBase
     Public Const MY_TOOL_DEFAULT_LANGUAGE As String = "en-US"
 
     Private Const PRIVATE_REG_SUB_PATH As String = "Software\PBU\SE Tools\Version " & MY_SE_VERSION_STR & "\Tools"
-    Private Const PRIVATE_CONFIG_FILE_SUB_PATH As String = "PBU\PBU_Tools"
+    Friend Const PRIVATE_CONFIG_FILE_SUB_PATH As String = "PBU\PBU_Tools"
 
     Public Const LOG_FILE_NAME As String = "AdvPropPublish.log"
     Public Const VARIABLE_COMMENT As String = "PBU AdvPropPublisher, published this variable"
@@ -81,9 +81,9 @@ Module ToolBase
 
     ' Release reference to COM object
     Friend Sub ReleaseCOM(ByVal [this] As Object)
-        ' Nothing is skipped. This drops one reference of the runtime wrapper; once its count
-        ' reaches zero, no variable holding the same object may use it.
-        If Not [this] Is Nothing Then
+        ' Nothing and objects that are no COM objects are skipped. This drops one reference of the
+        ' runtime wrapper; once its count reaches zero, no variable holding the same object may use it.
+        If Not [this] Is Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject([this]) Then
             System.Runtime.InteropServices.Marshal.ReleaseComObject([this])
         End If
     End Sub
@@ -119,7 +119,7 @@ Public Class PBUToolInfo
 
     Dim m_ToolName As String             ' filled based on parameter TOOLNAME in Language file
     Dim m_ToolDescription As String      ' filled based on parameter DESCRIPTION in Language file
-    Dim m_Nls As PBU.Framework.Text.NLS
+    Dim m_Nls As VALRETIA.Framework.Text.NLS
     Dim m_culture As String
     Public Sub New()
         ' These defaults let the host get English text if it asks for the name before any language
@@ -133,7 +133,7 @@ Public Class PBUToolInfo
         ' Only the first call loads a language, and that is always en-US. Later calls return the
         ' cached culture, including one set by SetLanguage.
         If m_Nls Is Nothing Then
-            m_Nls = New PBU.Framework.Text.NLS
+            m_Nls = New VALRETIA.Framework.Text.NLS
             m_culture = SetMyLanguage("en-US")
         End If
 
@@ -141,7 +141,7 @@ Public Class PBUToolInfo
     End Function
     Public Sub SetLanguage(ByVal Language As String) Implements Global.PBUTool.PBUToolInterfaces1.IPBUToolInfo.SetLanguage
         ' Unlike GetLanguage, this reloads the language file on every call.
-        If m_Nls Is Nothing Then m_Nls = New PBU.Framework.Text.NLS
+        If m_Nls Is Nothing Then m_Nls = New VALRETIA.Framework.Text.NLS
         m_culture = SetMyLanguage(Language)
     End Sub
 

@@ -76,17 +76,17 @@ Friend Module SE_AskProperties
         Next
 
         If GConfig.GlobalConfigMain.EnableDialog Then
-            g_Logging.WriteLog("CONF", , , "::User Dialog:: ON")
-            g_Logging.WriteLog("CONF",,, "Customer: " & DialogData.sCustomer)
-            g_Logging.WriteLog("CONF", , , "Width1: " & DialogData.nFieldWidth1 & ", " & "Width2: " & DialogData.nFieldWidth2 & ", " &
+            g_Logging.WriteLog("CONF", 0, 0, "::User Dialog:: ON")
+            g_Logging.WriteLog("CONF", 0, 0, "Customer: " & DialogData.sCustomer)
+            g_Logging.WriteLog("CONF", 0, 0, "Width1: " & DialogData.nFieldWidth1 & ", " & "Width2: " & DialogData.nFieldWidth2 & ", " &
                                      "Std. Color: " & DialogData.StdColor & ", " & "Mand.Color: " & DialogData.MandColor)
-            g_Logging.WriteLog("CONF", , , "Flags: R= Value required, D= in Draft, A= in Assembly, F= copy from filename, M= Material")
+            g_Logging.WriteLog("CONF", 0, 0, "Flags: R= Value required, D= in Draft, A= in Assembly, F= copy from filename, M= Material")
 
             For iField As Integer = 0 To GConfigExt.DialogFields.Count - 1
-                g_Logging.WriteLog("CONF", , , "FormField " & iField & PropFields(iField).ToString)
+                g_Logging.WriteLog("CONF", 0, 0, "FormField " & iField & PropFields(iField).ToString)
             Next
         Else
-            g_Logging.WriteLog("CONF", , , "::User Dialog:: OFF")
+            g_Logging.WriteLog("CONF", 0, 0, "::User Dialog:: OFF")
         End If
 
         GConfigExt = Nothing

@@ -535,7 +535,7 @@ Module SE_Asm
                                     oTempDoc = TryCast(.OccurrenceDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)
 
                                     sPartComment = oTempDoc.Name
-                                    oModels = GetDesignModels(oTempDoc)
+                                    oModels = Multibody.GetDesignModels(oTempDoc)
 
 
                                     For Each oMyPart In oModels

@@ -495,7 +495,7 @@ Module SE_SheetMetal
         If oDoc Is Nothing Then
             Return False
         End If
-        flatModel = GetSheetMeltalFlatModel(oDoc)
+        flatModel = Multibody.GetSheetMeltalFlatModel(oDoc)
 
         If flatModel Is Nothing Then
             Return False

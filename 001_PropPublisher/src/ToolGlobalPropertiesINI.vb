@@ -1293,6 +1293,7 @@ Friend Class ToolGlobalPropertiesINI
         Next
 
         ReadOptionEntry(CONF_PROPS_SPECIAL_CUSTOMER, "", _Customer)
+        ReadOptionEntry(CONF_PROPS_SHOW_FAVORITE_MATERIALS, False, _ShowFavoriteMaterials)
         ReadOptionEntry(CONF_PROPS_LABEL_WIDTH, 1400, _TitleWidth)
         ReadOptionEntry(CONF_PROPS_VALUE_WIDTH, 3600, _FieldWidth)
         ReadOptionEntry(CONF_PROPS_VALUE_COLOR_STD, "&H00FFFF80", _FieldColorStd)

@@ -518,6 +518,11 @@ End Module
     Friend Class Log_Helper
 
         ''' <summary>
+        ''' Level of debug details, logged at Debug.
+        ''' </summary>
+        Public Const MSG_DEBUG_INFO As Integer = 1
+
+        ''' <summary>
         ''' Module name, level and indent persist between calls. The shorter WriteLog overloads
         ''' reuse the last module name and, for the message-only overload, the last level.
         ''' </summary>

@@ -67,13 +67,13 @@ Module SplitValueProperties
                         .EnumValue = ExtensionsEnum.GetByEnumDescription(LengthUnit, sConfigUnit)
                         ' A unit name matching no case keeps the previous Factor, which is 0 right
                         ' after InitConfiguration, so such values convert to 0. Example: 0.25 m
-                        ' with Millimeter gives 0.25 × 1000 = 250.
+                        ' with mm gives 0.25 × 1000 = 250.
                         Select Case .EnumValue
-                            Case ToolOptionsValues.LengthUnits.Millimeter
+                            Case ToolOptionsValues.LengthUnits.mm
                                 .Factor = 1000
-                            Case ToolOptionsValues.LengthUnits.Centimeter
+                            Case ToolOptionsValues.LengthUnits.cm
                                 .Factor = 100
-                            Case ToolOptionsValues.LengthUnits.Meter
+                            Case ToolOptionsValues.LengthUnits.m
                                 .Factor = 1
                         End Select
                     End With
@@ -87,9 +87,9 @@ Module SplitValueProperties
                         .Name = sConfigUnit
                         .EnumValue = ExtensionsEnum.GetByEnumDescription(MassUnit, sConfigUnit)
                         Select Case .EnumValue
-                            Case ToolOptionsValues.MassUnits.Kilogram
+                            Case ToolOptionsValues.MassUnits.kg
                                 .Factor = 1
-                            Case ToolOptionsValues.MassUnits.Ton
+                            Case ToolOptionsValues.MassUnits.g
                                 .Factor = 1000
                         End Select
                     End With
@@ -103,14 +103,14 @@ Module SplitValueProperties
                         .Name = sConfigUnit
                         .EnumValue = ExtensionsEnum.GetByEnumDescription(VolumeUnit, sConfigUnit)
                         Select Case .EnumValue
-                            ' Example: 0.002 m³ with Liters gives 0.002 × 1000 = 2.
-                            Case ToolOptionsValues.VolumeUnits.CubicMillimeter
+                            ' Example: 0.002 m³ with dm3 gives 0.002 × 1000 = 2.
+                            Case ToolOptionsValues.VolumeUnits.mm3
                                 .Factor = 1000000000
-                            Case ToolOptionsValues.VolumeUnits.Milliliters
+                            Case ToolOptionsValues.VolumeUnits.cm3
                                 .Factor = 1000000
-                            Case ToolOptionsValues.VolumeUnits.Liters
+                            Case ToolOptionsValues.VolumeUnits.dm3
                                 .Factor = 1000
-                            Case ToolOptionsValues.VolumeUnits.CubicMeter
+                            Case ToolOptionsValues.VolumeUnits.m3
                                 .Factor = 1
                         End Select
                     End With
@@ -124,11 +124,11 @@ Module SplitValueProperties
                         .Name = sConfigUnit
                         .EnumValue = ExtensionsEnum.GetByEnumDescription(SurfaceUnit, sConfigUnit)
                         Select Case .EnumValue
-                            Case ToolOptionsValues.SurfaceUnits.SquareMillimeter
+                            Case ToolOptionsValues.SurfaceUnits.mm2
                                 .Factor = 1000000
-                            Case ToolOptionsValues.SurfaceUnits.Hectare
+                            Case ToolOptionsValues.SurfaceUnits.cm2
                                 .Factor = 10000
-                            Case ToolOptionsValues.SurfaceUnits.SquareMeter
+                            Case ToolOptionsValues.SurfaceUnits.m2
                                 .Factor = 1
                         End Select
                     End With
@@ -142,13 +142,13 @@ Module SplitValueProperties
                         .Name = sConfigUnit
                         .EnumValue = ExtensionsEnum.GetByEnumDescription(VelocityUnit, sConfigUnit)
                         Select Case .EnumValue
-                            Case ToolOptionsValues.VelocityUnits.Millimeter_second
+                            Case ToolOptionsValues.VelocityUnits.mm_s
                                 .Factor = 1000
-                            Case ToolOptionsValues.VelocityUnits.Kilometer_hour
+                            Case ToolOptionsValues.VelocityUnits.mm_min
                                 .Factor = (1000 / 60)
-                            Case ToolOptionsValues.VelocityUnits.Meter_second
+                            Case ToolOptionsValues.VelocityUnits.m_s
                                 .Factor = 1
-                            Case ToolOptionsValues.VelocityUnits.Meter_minute
+                            Case ToolOptionsValues.VelocityUnits.m_min
                                 .Factor = (1 / 60)
                         End Select
                     End With
@@ -162,9 +162,9 @@ Module SplitValueProperties
                         .Name = sConfigUnit
                         .EnumValue = ExtensionsEnum.GetByEnumDescription(TimeUnit, sConfigUnit)
                         Select Case .EnumValue
-                            Case ToolOptionsValues.TimeUnits.Second
+                            Case ToolOptionsValues.TimeUnits.s
                                 .Factor = 1
-                            Case ToolOptionsValues.TimeUnits.Minute
+                            Case ToolOptionsValues.TimeUnits.min
                                 .Factor = (1 / 60)
                         End Select
                     End With
@@ -181,7 +181,7 @@ Module SplitValueProperties
 #Region "Special value and unit"
     ' Mit seUnitDefault [58] gewünscht
     Public Sub SetSplitUnitProperties(ByVal SplitElement As VarSplitElement, ByVal dValue As Double,
-                                      ByVal oDoc As Object, ByVal oUOM As SolidEdgeFramework_PBU.UnitsOfMeasure,
+                                      ByVal oDoc As Object, ByVal oUOM As SolidEdgeFramework_VALRETIA.UnitsOfMeasure,
                                       ByVal bUseSEUnits As Boolean, Optional ByVal UnitSubIndex As Integer = 0)
         Dim sUnit As String = ""
         Dim length As Double
@@ -205,8 +205,8 @@ Module SplitValueProperties
         length = CalculateValueAndUnit(dValue, SplitElement, bUseSEUnits, oUOM, UnitSubIndex, sUnit)
 
         ' Writes the converted number first and then the unit text as a separate custom property.
-        PBU.SolidEdge.Basic.SEProperties.SetDocCustomProperty(oDoc, SplitElement.PropValRealName, length)
-        PBU.SolidEdge.Basic.SEProperties.SetDocCustomProperty(oDoc, SplitElement.PropUOMName, sUnit)
+        VALRETIA.SolidEdge.Basic.SEProperties.SetDocCustomProperty(oDoc, SplitElement.PropValRealName, length)
+        VALRETIA.SolidEdge.Basic.SEProperties.SetDocCustomProperty(oDoc, SplitElement.PropUOMName, sUnit)
         g_Logging.WriteLog("SPLT", 4, String.Format("Set Prop.: {0}, Unit: {1}>, value: {2:0.#######} {3}",
                                                     SplitElement.PropValRealName, SplitElement.PropUOMRealName, length, sUnit))
 
@@ -225,14 +225,14 @@ Module SplitValueProperties
         g_Logging.LoggingModule = "SPLT"
         g_Logging.WriteLog("SPLT", 4, String.Format("Remove prop.: {0} ", SplitElement.ToString))
         ' Removes the same value and unit pair that SetSplitUnitProperties writes.
-        PBU.SolidEdge.Basic.SEProperties.DeleteDocCustomProperty(oDoc, SplitElement.PropValRealName)
-        PBU.SolidEdge.Basic.SEProperties.DeleteDocCustomProperty(oDoc, SplitElement.PropUOMName)
+        VALRETIA.SolidEdge.Basic.SEProperties.DeleteDocCustomProperty(oDoc, SplitElement.PropValRealName)
+        VALRETIA.SolidEdge.Basic.SEProperties.DeleteDocCustomProperty(oDoc, SplitElement.PropUOMName)
         g_Logging.UnindentLog()
     End Sub
 
     ' neu: Mit seUnitDefault [58] gewünscht
     Private Function CalculateValueAndUnit(ByVal dValue As Double, ByVal SplitElement As VarSplitElement,
-                                           ByVal UseSEUnits As Boolean, ByVal UOM As SolidEdgeFramework_PBU.UnitsOfMeasure,
+                                           ByVal UseSEUnits As Boolean, ByVal UOM As SolidEdgeFramework_VALRETIA.UnitsOfMeasure,
                                            ByVal UnitSubIndex As Integer, ByRef UnitString As String) As Double
         Dim ValueString As String
         Dim length As Double
@@ -356,6 +356,26 @@ Module SplitValueProperties
 #End Region
 
 End Module
+
+''' <summary>
+''' Unit sub-index of a split value: None takes the general unit of its type.
+''' </summary>
+Friend Enum SplitBase
+    None = 0
+End Enum
+
+''' <summary>
+''' Unit types of the host's variables that the split properties convert.
+''' </summary>
+Friend Enum seUnitType
+    igDistance = 1
+    igMass = 3
+    igTime = 4
+    igSurface = 13
+    igVelocity = 37
+    igVolume = 56
+    igUnsupported = 58
+End Enum
 
 ''' <summary>
 ''' Name is the configured unit text and is also written as the unit property. EnumValue is the
