@@ -11,121 +11,217 @@ Namespace SolidEdgeDraft_VALRETIA
         igBackgroundSection = 1
     End Enum
 
+    ''' <summary>A drawing: &lt;ModelLink file="part.par"/&gt; for each model (relative to the drawing's
+    ''' folder), &lt;Section type="Working|Background"&gt;&lt;Sheet name=".." sizeOption=".."&gt;&lt;DrawingView
+    ''' scale="0.5" viewType="0" displayScale="false"/&gt;&lt;/Sheet&gt;&lt;/Section&gt;; the root's activeSheet
+    ''' names the active sheet (else the first working sheet).</summary>
     Partial Public Class DraftDocument
         Inherits SolidEdgeDocument
         Friend Sub New(app As Application, root As XElement, fullName As String)
             MyBase.New(app, root, fullName)
         End Sub
 
+        Private ReadOnly Property ActiveSheetElement As XElement
+            Get
+                Dim sheets As IEnumerable(Of XElement) = Data.Elements("Section").Elements("Sheet")
+                Dim name As String = CStr(Data.Attribute("activeSheet"))
+                Return If(sheets.FirstOrDefault(Function(s) CStr(s.Attribute("name")) = name),
+                          Data.Elements("Section").Where(Function(s) SectionType(s) = SheetSectionTypeConstants.igWorkingSection).Elements("Sheet").FirstOrDefault())
+            End Get
+        End Property
+
+        Friend Shared Function SectionType(section As XElement) As SheetSectionTypeConstants
+            Return If(CStr(section.Attribute("type")) = "Background", SheetSectionTypeConstants.igBackgroundSection, SheetSectionTypeConstants.igWorkingSection)
+        End Function
+
         Public ReadOnly Property ActiveSectionType As SheetSectionTypeConstants
             Get
-                Throw New NotImplementedException()
+                Return SectionType(ActiveSheetElement.Parent)
             End Get
         End Property
+
         Public ReadOnly Property ActiveSheet As Sheet
             Get
-                Throw New NotImplementedException()
+                Return New Sheet(Me, ActiveSheetElement)
             End Get
         End Property
+
         Public ReadOnly Property ModelLinks As ModelLinks
             Get
-                Throw New NotImplementedException()
+                Return New ModelLinks(Me)
             End Get
         End Property
     End Class
 
     Partial Public Class Sheet
+        Friend ReadOnly Document As DraftDocument
+        Friend ReadOnly Element As XElement
+
+        Friend Sub New(doc As DraftDocument, el As XElement)
+            Document = doc
+            Element = el
+        End Sub
+
         Public ReadOnly Property Name As String
             Get
-                Throw New NotImplementedException()
+                Return CStr(Element.Attribute("name"))
             End Get
         End Property
+
         Public ReadOnly Property SheetSetup As SheetSetup
             Get
-                Throw New NotImplementedException()
+                Return New SheetSetup(Element)
             End Get
         End Property
+
         Public ReadOnly Property Section As Section
             Get
-                Throw New NotImplementedException()
+                Return New Section(Document, Element.Parent)
             End Get
         End Property
+
         Public ReadOnly Property DrawingViews As DrawingViews
             Get
-                Throw New NotImplementedException()
+                Return New DrawingViews(Element)
             End Get
         End Property
     End Class
 
     Partial Public Class SheetSetup
+        Private ReadOnly _Sheet As XElement
+
+        Friend Sub New(sheet As XElement)
+            _Sheet = sheet
+        End Sub
+
         Public ReadOnly Property SheetSizeOption As Integer
             Get
-                Throw New NotImplementedException()
+                Return CInt(If(_Sheet.Attribute("sizeOption"), New XAttribute("x", 0)))
             End Get
         End Property
     End Class
 
     Partial Public Class Section
+        Friend ReadOnly Document As DraftDocument
+        Friend ReadOnly Element As XElement
+
+        Friend Sub New(doc As DraftDocument, el As XElement)
+            Document = doc
+            Element = el
+        End Sub
+
         Public ReadOnly Property Sheets As Sheets
             Get
-                Throw New NotImplementedException()
+                Return New Sheets(Me)
             End Get
         End Property
     End Class
 
     Partial Public Class Sheets
+        Implements IEnumerable
+        Private ReadOnly _Section As Section
+
+        Friend Sub New(section As Section)
+            _Section = section
+        End Sub
+
         Public ReadOnly Property Count As Integer
             Get
-                Throw New NotImplementedException()
+                Return _Section.Element.Elements("Sheet").Count
             End Get
         End Property
+
+        Public Function Item(Index As Integer) As Sheet
+            Return New Sheet(_Section.Document, _Section.Element.Elements("Sheet")(Index - 1))
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return _Section.Element.Elements("Sheet").Select(Function(e) New Sheet(_Section.Document, e)).GetEnumerator()
+        End Function
     End Class
 
     Partial Public Class DrawingViews
         Implements IEnumerable
+        Private ReadOnly _Sheet As XElement
+
+        Friend Sub New(sheet As XElement)
+            _Sheet = sheet
+        End Sub
+
         Public ReadOnly Property Count As Integer
             Get
-                Throw New NotImplementedException()
+                Return _Sheet.Elements("DrawingView").Count
             End Get
         End Property
+
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Throw New NotImplementedException()
+            Return _Sheet.Elements("DrawingView").Select(Function(e) New DrawingView(e)).GetEnumerator()
         End Function
     End Class
 
     Partial Public Class DrawingView
+        Friend ReadOnly Element As XElement
+
+        Friend Sub New(el As XElement)
+            Element = el
+        End Sub
+
         Public ReadOnly Property ScaleFactor As Double
             Get
-                Throw New NotImplementedException()
+                Return Double.Parse(CStr(If(Element.Attribute("scale"), New XAttribute("x", "1"))), CultureInfo.InvariantCulture)
             End Get
         End Property
+
         Public ReadOnly Property DrawingViewType As Integer
             Get
-                Throw New NotImplementedException()
+                Return CInt(If(Element.Attribute("viewType"), New XAttribute("x", 0)))
             End Get
         End Property
+
         Public ReadOnly Property DisplayScale As Boolean
             Get
-                Throw New NotImplementedException()
+                Return CBool(If(Element.Attribute("displayScale"), New XAttribute("x", False)))
             End Get
         End Property
     End Class
 
     Partial Public Class ModelLinks
+        Private ReadOnly _Doc As DraftDocument
+
+        Friend Sub New(doc As DraftDocument)
+            _Doc = doc
+        End Sub
+
         Public ReadOnly Property Count As Integer
             Get
-                Throw New NotImplementedException()
+                Return _Doc.Data.Elements("ModelLink").Count
             End Get
         End Property
+
         Public Function Item(Index As Integer) As ModelLink
-            Throw New NotImplementedException()
+            Return New ModelLink(_Doc, _Doc.Data.Elements("ModelLink")(Index - 1))
         End Function
     End Class
 
     Partial Public Class ModelLink
+        Private ReadOnly _Doc As DraftDocument
+        Friend ReadOnly Element As XElement
+
+        Friend Sub New(doc As DraftDocument, el As XElement)
+            _Doc = doc
+            Element = el
+        End Sub
+
+        Public ReadOnly Property FileName As String
+            Get
+                Return System.IO.Path.GetFullPath(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(_Doc.FullName), CStr(Element.Attribute("file"))))
+            End Get
+        End Property
+
+        ''' <summary>The linked model's document, read once by the application.</summary>
         Public ReadOnly Property ModelDocument As Object
             Get
-                Throw New NotImplementedException()
+                Return _Doc.Application.Documents.GetDocument(FileName)
             End Get
         End Property
     End Class

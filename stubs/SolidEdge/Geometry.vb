@@ -17,60 +17,98 @@ Namespace SolidEdgeGeometry_VALRETIA
         igNtGnSpline = 4
     End Enum
 
+    ''' <summary>A body: &lt;Body solid="true"&gt;&lt;Shell closed="true"&gt;&lt;Face id="1" type="Plane" area=".."&gt;..&lt;/Face&gt;&lt;/Shell&gt;&lt;/Body&gt;.</summary>
     Partial Public Class Body
+        Friend ReadOnly Element As XElement
+
+        Friend Sub New(el As XElement)
+            Element = el
+        End Sub
+
         Public ReadOnly Property Shells As IEnumerable
             Get
-                Throw New NotImplementedException()
+                Return Element.Elements("Shell").Select(Function(e) New Shell(e)).ToList()
             End Get
         End Property
+
+        ''' <summary>The faces of all shells; igQueryPlane only the planar ones.</summary>
         Public ReadOnly Property Faces(QueryType As FeatureTopologyQueryTypeConstants) As Faces
             Get
-                Throw New NotImplementedException()
+                Dim all As IEnumerable(Of XElement) = Element.Elements("Shell").Elements("Face")
+                If QueryType = FeatureTopologyQueryTypeConstants.igQueryPlane Then all = all.Where(Function(f) CStr(f.Attribute("type")) = "Plane")
+                Return New Faces(all)
             End Get
         End Property
+
         Public ReadOnly Property IsSolid As Boolean
             Get
-                Throw New NotImplementedException()
+                Return CBool(If(Element.Attribute("solid"), New XAttribute("x", True)))
             End Get
         End Property
     End Class
 
     Partial Public Class Shell
+        Friend ReadOnly Element As XElement
+
+        Friend Sub New(el As XElement)
+            Element = el
+        End Sub
+
         Public ReadOnly Property IsClosed As Boolean
             Get
-                Throw New NotImplementedException()
+                Return CBool(If(Element.Attribute("closed"), New XAttribute("x", True)))
             End Get
         End Property
+
         Public ReadOnly Property Faces As Faces
             Get
-                Throw New NotImplementedException()
+                Return New Faces(Element.Elements("Face"))
             End Get
         End Property
     End Class
 
     Partial Public Class Faces
         Implements IEnumerable
+        Private ReadOnly _Faces As List(Of Face)
+
+        Friend Sub New(elements As IEnumerable(Of XElement))
+            _Faces = elements.Select(Function(e) New Face(e)).ToList()
+        End Sub
+
         Public ReadOnly Property Count As Integer
             Get
-                Throw New NotImplementedException()
+                Return _Faces.Count
             End Get
         End Property
+
+        Public Function Item(Index As Integer) As Face
+            Return _Faces(Index - 1)
+        End Function
+
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Throw New NotImplementedException()
+            Return _Faces.GetEnumerator()
         End Function
     End Class
 
     Partial Public Class Face
+        Friend ReadOnly Element As XElement
+
+        Friend Sub New(el As XElement)
+            Element = el
+        End Sub
+
         Public ReadOnly Property ID As Integer
             Get
-                Throw New NotImplementedException()
+                Return CInt(Element.Attribute("id"))
             End Get
         End Property
+
         Public ReadOnly Property Area As Double
             Get
-                Throw New NotImplementedException()
+                Return Double.Parse(CStr(Element.Attribute("area")), CultureInfo.InvariantCulture)
             End Get
         End Property
+
         Public ReadOnly Property Edges As Object
             Get
                 Throw New NotImplementedException()
