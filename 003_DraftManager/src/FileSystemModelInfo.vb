@@ -96,7 +96,7 @@ Friend Class FileSystemModelInfo
         Next
     End Sub
 
-    Private Function IsCurrentUser(LastSavingUser As String) As Boolean
+    Friend Shared Function IsCurrentUser(LastSavingUser As String) As Boolean
         Dim CurrentUser As String = ""
 
         CurrentUser = Security.Principal.WindowsIdentity.GetCurrent().Name
