@@ -88,6 +88,11 @@ Module ToolBase
         End If
     End Sub
 
+    ' Status bar helper: shows the text in the application's status bar, "" clears it.
+    Friend Sub SetStatusBar(ByVal oApp As SolidEdgeFramework_VALRETIA.Application, ByVal Text As String)
+        oApp.StatusBar = Text
+    End Sub
+
     '----------------------------------------------------------------------------------
     ' get SE COM type of object
     Friend Function GetSEObjectCOMType(ByRef SEObject As Object) As Integer

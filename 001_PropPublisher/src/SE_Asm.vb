@@ -246,7 +246,7 @@ Module SE_Asm
                 End If
             End If
             oApp = oDoc.Application
-            SetStatusBar(oApp, 4, oDoc.Name)
+            Tool_Commons.SetStatusBar(oApp, 4, oDoc.Name)
             oApp = Nothing
 
             If Not bCheckSum Then

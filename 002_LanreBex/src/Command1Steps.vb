@@ -93,7 +93,7 @@ Friend Class Command1Steps
         ' The form is detached from the host window and the host gets idle time before Close and
         ' Dispose.
         If CurrentCommand.CmdDefinition.DoDialog Then
-            ToolBase.RemoveFormFromParent(CurrentCommand.Dialog)
+            DialogPosition.RemoveFormFromParent(CurrentCommand.Dialog)
             VALRETIATool.SEApplication.DoIdle()
             VALRETIATool.SEApplication.DoIdle()
             CType(CurrentCommand.Dialog, frmMain).Close()

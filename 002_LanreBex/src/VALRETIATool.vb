@@ -1,7 +1,7 @@
 Imports log4net
 Imports System.Reflection
 Imports System.Collections.ObjectModel
-Imports VALRETIATool.VALRETIAToolInterfaces1
+Imports PBUTool.PBUToolInterfaces1
 Imports LanreBex.TC_CommandSteps
 
 ''' <summary>

@@ -1,4 +1,4 @@
-Imports VALRETIATool.VALRETIAToolInterfaces1
+Imports PBUTool.PBUToolInterfaces1
 
 ''' <summary>
 ''' Reports the tool's name, description, key and language to the hosting framework. Name and

@@ -1,0 +1,127 @@
+Imports System.IO
+Imports System.Xml.Linq
+Imports SolidEdgeFramework_VALRETIA
+Imports SolidEdgeDraft_VALRETIA
+Imports LanreBex
+
+''' <summary>What the tolerance table's tests share: the tool started as the host starts it, drawings
+''' written from the XML of their active sheet, and modal dialogs answered from a timer.</summary>
+Friend Module TolTableHost
+
+    Friend Function StartLanreBex(app As Application, folder As String) As VALRETIATool
+        Dim tool As New VALRETIATool
+        Dim appObject As Object = app
+        Assert.True(tool.InitializeToolEx("en-US", appObject, folder))
+        Return tool
+    End Function
+
+    ''' <summary>Opens a drawing whose working sheet (A3, 420 x 297 mm) holds the given XML.</summary>
+    Friend Function OpenDrawing(app As Application, folder As String, sheetXml As String, Optional more As String = "") As DraftDocument
+        Dim file As String = WriteDocument(folder, Guid.NewGuid().ToString("N") & ".dft",
+            "<Document type='Draft'><Section type='Working'><Sheet name='Sheet1' width='0.42' height='0.297' background='BG'>" &
+            sheetXml & "</Sheet></Section><Section type='Background'><Sheet name='BG' width='0.42' height='0.297'>" & more & "</Sheet></Section></Document>")
+        Return CType(app.Documents.Open(file), DraftDocument)
+    End Function
+
+    ''' <summary>The settings saved on a sheet, as XML.</summary>
+    Friend Function SavedSettings(sheet As Sheet) As XElement
+        Dim list As AttributeSet = sheet.AttributeSets.Item("PBUSETools")
+        Return If(list Is Nothing OrElse list.Item("TolTableAttr") Is Nothing, Nothing, XElement.Parse(list.Item("TolTableAttr").Value))
+    End Function
+
+    ''' <summary>Runs the action; the first modal dialog it opens is handed to answer.</summary>
+    Friend Sub AnswerDialog(answer As Action(Of System.Windows.Forms.Form), action As Action)
+        Using t As New System.Windows.Forms.Timer With {.Interval = 100}
+            AddHandler t.Tick, Sub()
+                                   Dim f As System.Windows.Forms.Form = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().LastOrDefault(Function(x) x.Modal)
+                                   If f IsNot Nothing Then
+                                       t.Stop()
+                                       answer(f)
+                                   End If
+                               End Sub
+            t.Start()
+            action()
+        End Using
+    End Sub
+
+End Module
+
+Public Class TolTableStartTests
+
+    <Fact>
+    Public Sub ToolStartsWithShippedFilesAndEnablesItsCommandsOnDrawingsOnly()
+        Dim folder As String = NewFolder()
+        Dim app As New Application()
+        Dim tool As VALRETIATool = StartLanreBex(app, folder)
+
+        app.Documents.Open(WriteDocument(folder, "a.par", "<Document type='Part'/>"))
+        Assert.Equal(0, tool.GetUpdatedUICommand(0))
+        OpenDrawing(app, folder, "")
+        Assert.Equal(1, tool.GetUpdatedUICommand(0))
+
+        tool.TerminateTool()
+        Assert.Equal(0, tool.GetCommandCount())
+    End Sub
+
+    <Fact>
+    Public Sub WithoutGlobalPreferencesTheToolSaysSoAndLocksItsCommands()
+        Dim folder As String = NewFolder()
+        File.Delete(Path.Combine(folder, "ClsTab.xml"))
+        Dim app As New Application()
+        Dim tool As New VALRETIATool
+        Dim appObject As Object = app
+        Dim started As Boolean = True
+        Dim caption As String = ""
+
+        AnswerDialog(Sub(f)
+                         caption = f.Text
+                         f.Close()
+                     End Sub, Sub() started = tool.InitializeToolEx("en-US", appObject, folder))
+
+        Assert.False(started)
+        Assert.Equal("ClsTab", caption)
+        Dim doc As DraftDocument = OpenDrawing(app, folder, "")
+        Assert.Equal(0, tool.GetUpdatedUICommand(0))
+        Dim docObject As Object = doc
+        tool.StartCommand(0, docObject)
+        Assert.Null(SavedSettings(doc.ActiveSheet))
+    End Sub
+
+    <Fact>
+    Public Sub CommandTextsComeFromTheLanguageFile()
+        Dim tool As VALRETIATool = StartLanreBex(New Application(), NewFolder())
+        Assert.Equal(3, tool.GetCommandCount())
+        Assert.Equal("Delete tolerance table", tool.GetCommandText(2))
+        Assert.Equal("Set up the table of dimension tolerances in a dialog and draw it", tool.GetCommandDescription(1))
+        Assert.Equal("Drawing the tolerance table", tool.GetCommandStatusBar(0))
+        Assert.Equal("ClsTab_Cmd2.bmp", tool.GetCommandIconFile(1))
+    End Sub
+
+    <Fact>
+    Public Sub CommandsBelongToTheDraftEnvironment()
+        Dim tool As VALRETIATool = StartLanreBex(New Application(), NewFolder())
+        Assert.Equal({0, 1, 2}, tool.GetEnvironmentCommands("{08244193-B78D-11D2-9216-00C04F79BE98}"))
+        Assert.Null(tool.GetEnvironmentCommands("{26618394-09D6-11D1-BA07-080036230602}"))
+    End Sub
+
+    <Fact>
+    Public Sub OldFormatSettingsOnTheSheetAreUpgradedWhenTheTableIsDrawn()
+        Dim folder As String = NewFolder()
+        Dim app As New Application()
+        Dim tool As VALRETIATool = StartLanreBex(app, folder)
+        Dim old As String = "<TolTableProperties><SelectPos>BottomRight</SelectPos><TabellenForm>Limits</TabellenForm>" &
+                            "<BreiteMass>0.03</BreiteMass><LineHeight>0.007</LineHeight></TolTableProperties>"
+        Dim doc As DraftDocument = OpenDrawing(app, folder, "<AttributeSet name='PBUSETools'><Attribute name='TolTableAttr'><![CDATA[" & old & "]]></Attribute></AttributeSet>")
+
+        Dim docObject As Object = doc
+        tool.StartCommand(0, docObject)
+
+        Dim saved As XElement = SavedSettings(doc.ActiveSheet)
+        Assert.Equal("TolTableProperties1", saved.Name.LocalName)
+        Assert.Equal("0.007", saved.Element("CellHeight").Value)
+        Assert.Equal("BottomRight", saved.Element("SelectPos").Value)
+        Assert.Equal("Limits", saved.Element("TabellenForm").Value)
+        Assert.Equal("1", saved.Element("FilePrefsVersion").Value)
+    End Sub
+
+End Class
