@@ -74,7 +74,7 @@ Module Program
         Dim events As ApplicationEvents = app.ApplicationEvents
         Dim doc As SolidEdgeDocument = TryCast(app.ActiveDocument, SolidEdgeDocument)
         Dim argument As String = If(i + 1 < args.Length, args(i + 1), "")
-        Console.WriteLine("> " & args(i) & If(TakesArgument(args(i), argument), " " & argument, ""))
+        Console.WriteLine("> " & args(i) & If(TakesArgument(args(i), argument), " " & argument, "") & If(args(i) = "command", " " & args(i + 2), ""))
         Select Case args(i)
             Case "open"
                 doc = CType(app.Documents.Open(argument), SolidEdgeDocument)
