@@ -97,7 +97,7 @@ Module SE_Physikalisch
         g_Logging.WriteLog(2, "Begin set physical properties (Part)")
 
         ' A failed cast passes Nothing, which SetPartDocPhysicalAttributes rejects with False.
-        Call SetPartDocPhysicalAttributes(TryCast(oDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), ForceRecalculation)
+        SetPartPhysicalAttributes = SetPartDocPhysicalAttributes(TryCast(oDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), ForceRecalculation)
 
         g_Logging.WriteLog(2, "End set physical properties (Part)")
         g_Logging.UnindentLog()
@@ -108,7 +108,7 @@ Module SE_Physikalisch
         g_Logging.LoggingModule = "PHYS"
         g_Logging.WriteLog(2, "Begin set physical properties (SheetMetal)")
 
-        Call SetPartDocPhysicalAttributes(TryCast(oDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), ForceRecalculation)
+        SetPartPhysicalAttributes = SetPartDocPhysicalAttributes(TryCast(oDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), ForceRecalculation)
 
         g_Logging.WriteLog(2, "End set physical properties (SheetMetal)")
         g_Logging.UnindentLog()

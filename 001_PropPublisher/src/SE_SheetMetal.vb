@@ -177,7 +177,8 @@ Module SE_SheetMetal
         If (ForceRecalculation Or IsDocModified) Then
             'If true then read the current properties from the solid edge document
             '--------------------------------------------------------------------
-            IsDesignModuleActive = Multibody.IsMultiBody(oDoc, MBDesignPartCount, MBSheetMetalCount, MBFlatSheetMetalCount, MBPartCount, IsFlatModuleActive)
+            Multibody.IsMultiBody(oDoc, MBPartCount, MBSheetMetalCount, MBDesignPartCount, MBFlatSheetMetalCount, IsDesignModuleActive)
+            IsFlatModuleActive = (MBFlatSheetMetalCount > 0)
 
             ' In the design module exactly one sheet metal body is required. With two or more, the
             ' user is told and nothing is published. With none, nothing is published either.

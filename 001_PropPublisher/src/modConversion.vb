@@ -145,11 +145,11 @@ Module SplitValueProperties
                             Case ToolOptionsValues.VelocityUnits.mm_s
                                 .Factor = 1000
                             Case ToolOptionsValues.VelocityUnits.mm_min
-                                .Factor = (1000 / 60)
+                                .Factor = 60000
                             Case ToolOptionsValues.VelocityUnits.m_s
                                 .Factor = 1
                             Case ToolOptionsValues.VelocityUnits.m_min
-                                .Factor = (1 / 60)
+                                .Factor = 60
                         End Select
                     End With
                 Else

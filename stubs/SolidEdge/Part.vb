@@ -72,15 +72,38 @@ Namespace SolidEdgePart_VALRETIA
             End Get
         End Property
 
+        ''' <summary>seUserDefined when the document has &lt;UserPhysicalProperties/&gt;, seComputed when the
+        ''' first model's properties were computed with the current density, else seOutOfDate.</summary>
         Public ReadOnly Property PhysicalPropertiesStatus As PhysicalPropertiesStatusConstants
             Get
-                Throw New NotImplementedException()
+                If Data.Element("UserPhysicalProperties") IsNot Nothing Then Return PhysicalPropertiesStatusConstants.seUserDefined
+                If Models.Count > 0 AndAlso Models.Item(1).IsUpToDate Then Return PhysicalPropertiesStatusConstants.seComputed
+                Return PhysicalPropertiesStatusConstants.seOutOfDate
             End Get
         End Property
 
+        ''' <summary>The user's values: &lt;UserPhysicalProperties volume="m³" area="m²" mass="kg"/&gt;.</summary>
         Public Sub GetUserPhysicalProperties(ByRef Volume As Double, ByRef Area As Double, ByRef Mass As Double, ByRef CenterOfGravity As Array, ByRef CenterOfVolume As Array, ByRef GlobalMoments As Array, ByRef PrincipalMoments As Array, ByRef PrincipalAxes As Array, ByRef RadiiOfGyration As Array)
-            Throw New NotImplementedException()
+            Dim el As XElement = Data.Element("UserPhysicalProperties")
+            Volume = Number(el, "volume") : Area = Number(el, "area") : Mass = Number(el, "mass")
         End Sub
+
+        ''' <summary>What the variables Mass, Volume and Surface_Area show: the user's values, else the
+        ''' first model's last computed ones (0 before any computation).</summary>
+        Friend Function PhysicalData() As Double()
+            If PhysicalPropertiesStatus = PhysicalPropertiesStatusConstants.seUserDefined Then
+                Dim el As XElement = Data.Element("UserPhysicalProperties")
+                Return {Number(el, "mass"), Number(el, "volume"), Number(el, "area")}
+            End If
+            Dim computed As XElement = If(Models.Count > 0, Models.Item(1).Element.Element("PhysicalProperties"), Nothing)
+            Return {Number(computed, "mass"), Number(computed, "volume"), Number(computed, "area")}
+        End Function
+
+        ''' <summary>A number attribute (invariant culture); 0 when the element or attribute is missing.</summary>
+        Friend Shared Function Number(el As XElement, name As String) As Double
+            Dim att As XAttribute = If(el Is Nothing, Nothing, el.Attribute(name))
+            Return If(att Is Nothing, 0, Double.Parse(att.Value, CultureInfo.InvariantCulture))
+        End Function
 
         Private Shared ReadOnly GlobalNames As String() = {"", "density", "accuracy", "material"}
 
@@ -172,12 +195,40 @@ Namespace SolidEdgePart_VALRETIA
             End Get
         End Property
 
+        ''' <summary>True when the last computed properties (&lt;PhysicalProperties/&gt;) used the document's current density.</summary>
+        Friend ReadOnly Property IsUpToDate As Boolean
+            Get
+                Dim computed As XElement = Element.Element("PhysicalProperties")
+                Return computed IsNot Nothing AndAlso ModelDocument.Number(computed, "density") = ModelDocument.Number(_Doc.Section("Global", False), "density")
+            End Get
+        End Property
+
+        ''' <summary>The document's density and accuracy and the last computed values; Status 1 when
+        ''' they are up to date, else 0.</summary>
         Public Sub GetPhysicalProperties(ByRef Status As Integer, ByRef Density As Double, ByRef Accuracy As Double, ByRef Volume As Double, ByRef Area As Double, ByRef Mass As Double, ByRef CenterOfGravity As Array, ByRef CenterOfVolume As Array, ByRef GlobalMoments As Array, ByRef PrincipalMoments As Array, ByRef PrincipalAxes As Array, ByRef RadiiOfGyration As Array, ByRef RelativeAccuracyAchieved As Double)
-            Throw New NotImplementedException()
+            Dim computed As XElement = Element.Element("PhysicalProperties")
+            Status = If(IsUpToDate, 1, 0)
+            Density = ModelDocument.Number(_Doc.Section("Global", False), "density")
+            Accuracy = ModelDocument.Number(_Doc.Section("Global", False), "accuracy")
+            RelativeAccuracyAchieved = ModelDocument.Number(computed, "accuracy")
+            Volume = ModelDocument.Number(computed, "volume")
+            Area = ModelDocument.Number(computed, "area")
+            Mass = ModelDocument.Number(computed, "mass")
         End Sub
 
+        ''' <summary>Computes mass = density (kg/m³) x the model's volume (m³); the area is the model's
+        ''' (m², else the sum of its body's face areas). The result is kept in the model as
+        ''' &lt;PhysicalProperties density accuracy volume area mass/&gt;.</summary>
         Public Sub ComputePhysicalProperties(ByRef Density As Double, ByRef Accuracy As Double, ByRef Volume As Double, ByRef Area As Double, ByRef Mass As Double, ByRef CenterOfGravity As Array, ByRef CenterOfVolume As Array, ByRef GlobalMoments As Array, ByRef PrincipalMoments As Array, ByRef PrincipalAxes As Array, ByRef RadiiOfGyration As Array, ByRef RelativeAccuracyAchieved As Double, ByRef Status As Integer)
-            Throw New NotImplementedException()
+            Volume = ModelDocument.Number(Element, "volume")
+            Area = If(Element.Attribute("area") IsNot Nothing, ModelDocument.Number(Element, "area"),
+                      Element.Elements("Body").Descendants("Face").Sum(Function(f) ModelDocument.Number(f, "area")))
+            Mass = Density * Volume
+            RelativeAccuracyAchieved = Accuracy
+            Element.SetElementValue("PhysicalProperties", Nothing)
+            Element.Add(New XElement("PhysicalProperties", New XAttribute("density", Density), New XAttribute("accuracy", Accuracy),
+                                     New XAttribute("volume", Volume), New XAttribute("area", Area), New XAttribute("mass", Mass)))
+            Status = 1
         End Sub
     End Class
 

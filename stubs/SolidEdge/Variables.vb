@@ -17,9 +17,26 @@ Namespace SolidEdgeFramework_VALRETIA
             _Doc = doc
         End Sub
 
+        Private Shared ReadOnly PhysicalVariables As String()() = {New String() {"Mass", "3"}, New String() {"Volume", "56"}, New String() {"Surface_Area", "13"}}
+
+        ''' <summary>The table; in a part or sheet-metal document with the system variables Mass, Volume
+        ''' and Surface_Area, whose values are the document's physical data.</summary>
         Private ReadOnly Property Table As XElement
             Get
-                Return _Doc.Section("Variables")
+                Dim el As XElement = _Doc.Section("Variables")
+                Dim model As SolidEdgePart_VALRETIA.ModelDocument = TryCast(_Doc, SolidEdgePart_VALRETIA.ModelDocument)
+                If model IsNot Nothing Then
+                    Dim values As Double() = model.PhysicalData()
+                    For i As Integer = 0 To 2
+                        Dim v As XElement = el.Elements("Variable").FirstOrDefault(Function(e) CStr(e.Attribute("name")) = PhysicalVariables(i)(0))
+                        If v Is Nothing Then
+                            v = New XElement("Variable", New XAttribute("name", PhysicalVariables(i)(0)), New XAttribute("unit", PhysicalVariables(i)(1)))
+                            el.Add(v)
+                        End If
+                        v.SetAttributeValue("value", values(i).ToString("R", CultureInfo.InvariantCulture))
+                    Next
+                End If
+                Return el
             End Get
         End Property
 
