@@ -47,24 +47,26 @@ Public Class PropPublisherPhysicalTests
         Return doc
     End Function
 
-    Private Shared Function Variable(doc As SolidEdgeDocument, name As String) As variable
+    Friend Shared Function Variable(doc As SolidEdgeDocument, name As String) As variable
         Return CType(doc.Variables.Translate(name), variable)
     End Function
 
-    ''' <summary>Runs the action and closes each message box it opens; returns how many were closed.</summary>
-    Private Shared Function AnswerMessageBoxes(action As Action) As Integer
-        Dim closed As Integer = 0
+    ''' <summary>Runs the action and answers each message box it opens; returns their texts.</summary>
+    Friend Shared Function AnswerMessageBoxes(action As Action, Optional answer As Windows.Forms.DialogResult = Windows.Forms.DialogResult.OK) As List(Of String)
+        Dim texts As New List(Of String)
         Using timer As New Windows.Forms.Timer With {.Interval = 200}
             AddHandler timer.Tick, Sub()
                                        For Each box As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToList()
-                                           box.Close()
-                                           closed += 1
+                                           ' the message text is a field of the runtime's message box form
+                                           Dim field As Reflection.FieldInfo = box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                           texts.Add(If(field Is Nothing, box.Text, CStr(field.GetValue(box))))
+                                           box.DialogResult = answer
                                        Next
                                    End Sub
             timer.Start()
             action()
         End Using
-        Return closed
+        Return texts
     End Function
 
     <Fact>
@@ -149,7 +151,7 @@ Public Class PropPublisherPhysicalTests
     Public Sub BendTableCountAboveTheFlatsFoldsIsLoweredAfterAMessage()
         Dim doc As SolidEdgeDocument = Nothing
 
-        Assert.Equal(1, AnswerMessageBoxes(Sub() doc = SaveWithSheetMetalOn("plate.psm", SheetMetal(3))))
+        Assert.Contains("The flat pattern has 1 bends, the bend table 3", AnswerMessageBoxes(Sub() doc = SaveWithSheetMetalOn("plate.psm", SheetMetal(3))).Single())
 
         Assert.Equal(1.0, Variable(doc, "Bends").Value)
     End Sub

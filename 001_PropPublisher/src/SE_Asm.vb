@@ -365,13 +365,13 @@ Module SE_Asm
 
             If _VolumeEnabled Then
                 MV = ToolCreateVariable(oDoc, _VolumePublish, _
-                    IIf(sVolumeComment = "", "VALRETIA AdvPropPublisher, published this variable", sMassComment).ToString, False)
+                    IIf(sVolumeComment = "", "VALRETIA AdvPropPublisher, published this variable", sVolumeComment).ToString, False)
                 ReleaseCOM(MV)
             End If
 
             If _SurfaceEnabled AndAlso (_PsmSurfaceEnabled Or _ParSurfaceEnabled) Then
                 MV = ToolCreateVariable(DirectCast(oDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), _SurfacePublish, _
-                    IIf(sSurfaceComment = "", "VALRETIA AdvPropPublisher, published this variable", sMassComment).ToString, True)
+                    IIf(sSurfaceComment = "", "VALRETIA AdvPropPublisher, published this variable", sSurfaceComment).ToString, True)
                 ' The surface value is assigned only when it differs from dSurface.
                 If MV IsNot Nothing AndAlso (MV.Value <> dSurface) Then
                     MV.Value = dSurface
@@ -624,7 +624,7 @@ Module SE_Asm
                                                         If oType = VariableReturnStatus.NotFound Then
                                                             g_Logging.WriteLog(1, "Show User Dialog: no Variable (GetVariableValue)")
                                                             MsgBox(MyNls.GetNLString("Messages.ErrVariable", iMsg, _SurfacePublish.VariableRealName, oDocument.Name) & _
-                                                                IIf(_DisplayErrors = ToolOptionsValues.AsmSumErrorMode.OnlyFirstError, "", vbNewLine & MyNls.GetNLString("Messages.MsgNoMoreErrors", iMsg)).ToString, MsgBoxStyle.SystemModal, _LocalToolName)
+                                                                IIf(_DisplayErrors <> ToolOptionsValues.AsmSumErrorMode.OnlyFirstError, "", vbNewLine & MyNls.GetNLString("Messages.MsgNoMoreErrors", iMsg)).ToString, MsgBoxStyle.SystemModal, _LocalToolName)
                                                         ElseIf oType = VariableReturnStatus.InvalidValue Then
                                                             g_Logging.WriteLog(1, "Show User Dialog: wrong Value (GetVariableValue)")
                                                             MsgBox(sSurfaceComment & MyNls.GetNLString("Messages.ErrVariableValue", iMsg, _SurfacePublish.VariableRealName, dAsmSurface.ToString, oDocument.Name) & _

@@ -22,9 +22,15 @@ Namespace SolidEdgeAssembly_VALRETIA
 
         Public ReadOnly Property PhysicalProperties As PhysicalProperties
             Get
-                Throw New NotImplementedException()
+                Return New PhysicalProperties(Me)
             End Get
         End Property
+
+        ''' <summary>What the variables Mass and Volume show: the sums over the occurrences.</summary>
+        Friend Function PhysicalData() As Double()
+            Dim sums As Double() = PhysicalProperties.Sums()
+            Return {sums(0), sums(1)}
+        End Function
 
         Public ReadOnly Property GeometricVersion As Integer
             Get
@@ -105,32 +111,80 @@ Namespace SolidEdgeAssembly_VALRETIA
             End Get
         End Property
 
+        ''' <summary>An occurrence with a body of its own (&lt;Occurrence ..&gt;&lt;Body ../&gt;&lt;/Occurrence&gt;) overrides its document's body.</summary>
         Public ReadOnly Property HasBodyOverride As Boolean
             Get
-                Throw New NotImplementedException()
+                Return Element.Element("Body") IsNot Nothing
             End Get
         End Property
+
         Public ReadOnly Property Body As Object
             Get
-                Throw New NotImplementedException()
+                Dim el As XElement = Element.Element("Body")
+                Return If(el Is Nothing, Nothing, New SolidEdgeGeometry_VALRETIA.Body(el))
             End Get
         End Property
+
+        ''' <summary>Lets the document be changed; a write-protected file can't be made writable.</summary>
         Public Sub MakeWritable()
-            Throw New NotImplementedException()
+            If (System.IO.File.GetAttributes(OccurrenceFileName) And System.IO.FileAttributes.ReadOnly) <> 0 Then
+                Throw New UnauthorizedAccessException("The file is write-protected: " & OccurrenceFileName)
+            End If
+            CType(OccurrenceDocument, SolidEdgeDocument).Data.SetAttributeValue("readOnly", Nothing)
         End Sub
     End Class
 
+    ''' <summary>The assembly's physical properties: the sums over the occurrences included in them whose
+    ''' file is there (a part's physical data, a sub-assembly's sums). They are up to date when every
+    ''' included part's physical properties are.</summary>
     Partial Public Class PhysicalProperties
-        Public ReadOnly Property IsUpToDate As Boolean
+        Private ReadOnly _Asm As AssemblyDocument
+
+        Friend Sub New(asm As AssemblyDocument)
+            _Asm = asm
+        End Sub
+
+        Private ReadOnly Property Included As IEnumerable(Of Object)
             Get
-                Throw New NotImplementedException()
+                Return _Asm.Occurrences.Cast(Of Occurrence)().Where(Function(o) o.IncludeInPhysicalProperties AndAlso System.IO.File.Exists(o.OccurrenceFileName)).Select(Function(o) o.OccurrenceDocument).ToList()
             End Get
         End Property
+
+        Public ReadOnly Property IsUpToDate As Boolean
+            Get
+                Return Included.All(Function(d) If(TypeOf d Is AssemblyDocument, CType(d, AssemblyDocument).PhysicalProperties.IsUpToDate,
+                                                   CType(d, SolidEdgePart_VALRETIA.ModelDocument).PhysicalPropertiesStatus <> SolidEdgePart_VALRETIA.PhysicalPropertiesStatusConstants.seOutOfDate))
+            End Get
+        End Property
+
+        ''' <summary>Computes the physical properties of every included part that is out of date.</summary>
         Public Sub Update()
-            Throw New NotImplementedException()
+            For Each d As Object In Included
+                If TypeOf d Is AssemblyDocument Then
+                    CType(d, AssemblyDocument).PhysicalProperties.Update()
+                Else
+                    CType(d, SolidEdgePart_VALRETIA.ModelDocument).UpdatePhysicalProperties()
+                End If
+            Next
         End Sub
+
+        ''' <summary>Mass, volume and area summed over the included occurrences.</summary>
+        Friend Function Sums() As Double()
+            Dim total As Double() = {0, 0, 0}
+            For Each d As Object In Included
+                Dim values As Double() = If(TypeOf d Is AssemblyDocument, CType(d, AssemblyDocument).PhysicalProperties.Sums(), CType(d, SolidEdgePart_VALRETIA.ModelDocument).PhysicalData())
+                For i As Integer = 0 To 2
+                    total(i) += values(i)
+                Next
+            Next
+            Return total
+        End Function
+
         Public Sub GetAssemblyPhysicalProperties(ByRef Mass As Double, ByRef Volume As Double, ByRef Area As Double, ByRef CenterOfGravity As Array, ByRef CenterOfVolume As Array, ByRef GlobalMoments As Array, ByRef PrincipalMoments As Array, ByRef PrincipalAxes As Array, ByRef RadiiOfGyration As Array, ByRef CGPoint As Array, ByRef CoordinateSystem As Array, ByRef IsAssemblyProperty As Boolean, ByRef IsValid As Boolean)
-            Throw New NotImplementedException()
+            Dim total As Double() = Sums()
+            Mass = total(0) : Volume = total(1) : Area = total(2)
+            IsAssemblyProperty = False
+            IsValid = IsUpToDate
         End Sub
     End Class
 

@@ -6,10 +6,12 @@ Imports SolidEdgeFramework_VALRETIA
 
 Namespace SolidEdgePart_VALRETIA
 
+    ''' <summary>A part's design body is its solid body: the code counts it as igNormalBody (Multibody)
+    ''' and sums its surface as igSolidBody (assembly PAR surface mode).</summary>
     Public Enum AddBodyTypeConstants
         igNormalBody = 0
         igSheetMetalBody = 1
-        igSolidBody = 2
+        igSolidBody = igNormalBody
         igConstructionBody = 3
     End Enum
 
@@ -98,6 +100,18 @@ Namespace SolidEdgePart_VALRETIA
             Dim computed As XElement = If(Models.Count > 0, Models.Item(1).Element.Element("PhysicalProperties"), Nothing)
             Return {Number(computed, "mass"), Number(computed, "volume"), Number(computed, "area")}
         End Function
+
+        ''' <summary>Computes the first model's physical properties with the document's density and
+        ''' accuracy when they are out of date.</summary>
+        Friend Sub UpdatePhysicalProperties()
+            If PhysicalPropertiesStatus <> PhysicalPropertiesStatusConstants.seOutOfDate OrElse Models.Count = 0 Then Return
+            Dim globals As XElement = Section("Global", False)
+            Dim density As Double = Number(globals, "density"), accuracy As Double = Number(globals, "accuracy")
+            Dim volume, area, mass, achieved As Double
+            Dim status As Integer
+            Dim unused As Array = Nothing
+            Models.Item(1).ComputePhysicalProperties(density, accuracy, volume, area, mass, unused, unused, unused, unused, unused, unused, achieved, status)
+        End Sub
 
         ''' <summary>A number attribute (invariant culture); 0 when the element or attribute is missing.</summary>
         Friend Shared Function Number(el As XElement, name As String) As Double

@@ -20,14 +20,16 @@ Namespace SolidEdgeFramework_VALRETIA
         Private Shared ReadOnly PhysicalVariables As String()() = {New String() {"Mass", "3"}, New String() {"Volume", "56"}, New String() {"Surface_Area", "13"}}
 
         ''' <summary>The table; in a part or sheet-metal document with the system variables Mass, Volume
-        ''' and Surface_Area, whose values are the document's physical data.</summary>
+        ''' and Surface_Area, in an assembly with Mass and Volume, whose values are the document's
+        ''' physical data.</summary>
         Private ReadOnly Property Table As XElement
             Get
                 Dim el As XElement = _Doc.Section("Variables")
-                Dim model As SolidEdgePart_VALRETIA.ModelDocument = TryCast(_Doc, SolidEdgePart_VALRETIA.ModelDocument)
-                If model IsNot Nothing Then
-                    Dim values As Double() = model.PhysicalData()
-                    For i As Integer = 0 To 2
+                Dim values As Double() = Nothing
+                If TypeOf _Doc Is SolidEdgePart_VALRETIA.ModelDocument Then values = CType(_Doc, SolidEdgePart_VALRETIA.ModelDocument).PhysicalData()
+                If TypeOf _Doc Is SolidEdgeAssembly_VALRETIA.AssemblyDocument Then values = CType(_Doc, SolidEdgeAssembly_VALRETIA.AssemblyDocument).PhysicalData()
+                If values IsNot Nothing Then
+                    For i As Integer = 0 To values.Length - 1
                         Dim v As XElement = el.Elements("Variable").FirstOrDefault(Function(e) CStr(e.Attribute("name")) = PhysicalVariables(i)(0))
                         If v Is Nothing Then
                             v = New XElement("Variable", New XAttribute("name", PhysicalVariables(i)(0)), New XAttribute("unit", PhysicalVariables(i)(1)))
