@@ -69,7 +69,10 @@ Namespace AMS.Profile
             Dim found As Boolean
             Dim i As Integer = Locate(lines, Section, Entry, found)
             If Not found Then Return Nothing
-            Return lines(i).Substring(lines(i).IndexOf("="c) + 1).Trim()
+            ' as the Windows profile functions do, one pair of enclosing quotes is dropped
+            Dim value As String = lines(i).Substring(lines(i).IndexOf("="c) + 1).Trim()
+            If value.Length >= 2 AndAlso value.StartsWith("""") AndAlso value.EndsWith("""") Then value = value.Substring(1, value.Length - 2)
+            Return value
         End Function
 
         Public Overrides Sub SetValue(Section As String, Entry As String, Value As Object)
