@@ -368,7 +368,7 @@ Friend Class PropDialog
             ' FieldEnabled decides what is written back, not the Enabled state of the control.
             If currProp.FieldEnabled Then
                 If currProp.IsMaterial Then
-                    If Not (SE_AskProperties.DialogData.bIsASM And SE_AskProperties.DialogData.bIsDraft) _
+                    If Not (SE_AskProperties.DialogData.bIsASM Or SE_AskProperties.DialogData.bIsDraft) _
                     And Not SE_AskProperties.sNewMaterial Is Nothing Then
                         SE_PropMapping.PropertiesIntern.SetPropertyValue(currProp.PropCol, currProp.PropName, SE_AskProperties.sNewMaterial)
                     End If

@@ -360,8 +360,7 @@ Module SE_PropMapping
                         If Not sNewValue Is Nothing Then
                             ' New Value for Target prop
                             CalculateMapping = sNewValue
-                            ' SetPropertyValue only updates cached entries, so this takes effect
-                            ' only if the target was read into PropertiesIntern earlier.
+                            Call PropertiesIntern.GetTargetProperty(oDocument, .sDestColl, .sDestProp)
                             Call PropertiesIntern.SetPropertyValue(.sDestColl, .sDestProp, sNewValue)
 
                         End If
