@@ -526,7 +526,7 @@ Friend Module SE_AskProperties
                 If DirectCast(TableList, Array).Length > 0 Then
                     MList.Add(VALRETIATool.MyNls.GetNLString("PropertyDialog.MRUMaterials", nlsIndex))
                 End If
-                For Each MatName As Object In DirectCast(TableList, Array)
+                For Each MatName As Object In DirectCast(MatList, Array)
                     MList.Add(MatName.ToString)
                 Next
             Else
@@ -555,7 +555,7 @@ Friend Module SE_AskProperties
                 If DirectCast(TableList, Array).Length > 0 Then
                     MList.Add(VALRETIATool.MyNls.GetNLString("PropertyDialog.FavoriteMaterials", nlsIndex))
                 End If
-                For Each MatName As Object In DirectCast(TableList, Array)
+                For Each MatName As Object In DirectCast(MatList, Array)
                     MList.Add(MatName.ToString)
                 Next
             Else

@@ -84,9 +84,11 @@ Namespace SolidEdgePart_VALRETIA
 
         Private Shared ReadOnly GlobalNames As String() = {"", "density", "accuracy", "material"}
 
-        ''' <summary>Density (kg/m³), accuracy and material of the document; a missing one throws.</summary>
+        ''' <summary>Density (kg/m³), accuracy and material of the document; a missing density or
+        ''' accuracy throws, a missing material is "".</summary>
         Public Sub GetGlobalParameter(Parameter As Integer, ByRef Value As Object)
             Dim att As XAttribute = Section("Global").Attribute(GlobalNames(Parameter))
+            If att Is Nothing AndAlso Parameter = PartGlobalConstants.seMaterial Then att = New XAttribute("material", "")
             If att Is Nothing Then Throw New ArgumentException("Global parameter not set: " & GlobalNames(Parameter))
             If Parameter = PartGlobalConstants.seMaterial Then
                 Value = att.Value
