@@ -40,26 +40,11 @@ Namespace SolidEdgeAssembly_VALRETIA
     End Class
 
     Partial Public Class Occurrences
-        Implements IEnumerable
-        Private ReadOnly _Asm As AssemblyDocument
+        Inherits SolidEdgeFramework_VALRETIA.ElementList(Of Occurrence)
 
         Friend Sub New(asm As AssemblyDocument)
-            _Asm = asm
+            MyBase.New(Function() asm.Data.Elements("Occurrence").Select(Function(e, i) New Occurrence(asm, e, i + 1)))
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _Asm.Data.Elements("Occurrence").Count
-            End Get
-        End Property
-
-        Public Function Item(Index As Integer) As Occurrence
-            Return New Occurrence(_Asm, _Asm.Data.Elements("Occurrence")(Index - 1), Index)
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _Asm.Data.Elements("Occurrence").Select(Function(e, i) New Occurrence(_Asm, e, i + 1)).GetEnumerator()
-        End Function
     End Class
 
     Partial Public Class Occurrence
@@ -120,8 +105,7 @@ Namespace SolidEdgeAssembly_VALRETIA
 
         Public ReadOnly Property Body As Object
             Get
-                Dim el As XElement = Element.Element("Body")
-                Return If(el Is Nothing, Nothing, New SolidEdgeGeometry_VALRETIA.Body(el))
+                Return SolidEdgeGeometry_VALRETIA.Body.OfElement(Element)
             End Get
         End Property
 

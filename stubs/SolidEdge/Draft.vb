@@ -118,45 +118,19 @@ Namespace SolidEdgeDraft_VALRETIA
     End Class
 
     Partial Public Class Sheets
-        Implements IEnumerable
-        Private ReadOnly _Section As Section
+        Inherits SolidEdgeFramework_VALRETIA.ElementList(Of Sheet)
 
         Friend Sub New(section As Section)
-            _Section = section
+            MyBase.New(Function() section.Element.Elements("Sheet").Select(Function(e) New Sheet(section.Document, e)))
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _Section.Element.Elements("Sheet").Count
-            End Get
-        End Property
-
-        Public Function Item(Index As Integer) As Sheet
-            Return New Sheet(_Section.Document, _Section.Element.Elements("Sheet")(Index - 1))
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _Section.Element.Elements("Sheet").Select(Function(e) New Sheet(_Section.Document, e)).GetEnumerator()
-        End Function
     End Class
 
     Partial Public Class DrawingViews
-        Implements IEnumerable
-        Private ReadOnly _Sheet As XElement
+        Inherits SolidEdgeFramework_VALRETIA.ElementList(Of DrawingView)
 
         Friend Sub New(sheet As XElement)
-            _Sheet = sheet
+            MyBase.New(Function() sheet.Elements("DrawingView").Select(Function(e) New DrawingView(e)))
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _Sheet.Elements("DrawingView").Count
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _Sheet.Elements("DrawingView").Select(Function(e) New DrawingView(e)).GetEnumerator()
-        End Function
     End Class
 
     Partial Public Class DrawingView
@@ -186,21 +160,11 @@ Namespace SolidEdgeDraft_VALRETIA
     End Class
 
     Partial Public Class ModelLinks
-        Private ReadOnly _Doc As DraftDocument
+        Inherits SolidEdgeFramework_VALRETIA.ElementList(Of ModelLink)
 
         Friend Sub New(doc As DraftDocument)
-            _Doc = doc
+            MyBase.New(Function() doc.Data.Elements("ModelLink").Select(Function(e) New ModelLink(doc, e)))
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _Doc.Data.Elements("ModelLink").Count
-            End Get
-        End Property
-
-        Public Function Item(Index As Integer) As ModelLink
-            Return New ModelLink(_Doc, _Doc.Data.Elements("ModelLink")(Index - 1))
-        End Function
     End Class
 
     Partial Public Class ModelLink

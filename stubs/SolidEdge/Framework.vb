@@ -122,6 +122,31 @@ Namespace SolidEdgeFramework_VALRETIA
         End Sub
     End Class
 
+    ''' <summary>A collection of a document's objects, each read from one element of its file.</summary>
+    Public Class ElementList(Of T)
+        Implements IEnumerable
+
+        Private ReadOnly _Items As Func(Of IEnumerable(Of T))
+
+        Friend Sub New(items As Func(Of IEnumerable(Of T)))
+            _Items = items
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return _Items().Count()
+            End Get
+        End Property
+
+        Public Function Item(Index As Integer) As T
+            Return _Items().ElementAt(Index - 1)
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return _Items().GetEnumerator()
+        End Function
+    End Class
+
     ''' <summary>The open documents; a document file read for another (occurrence, model link) is
     ''' loaded once and kept, without becoming a window of its own.</summary>
     Public Class Documents

@@ -25,6 +25,12 @@ Namespace SolidEdgeGeometry_VALRETIA
             Element = el
         End Sub
 
+        ''' <summary>The body held by an element (a model, flat pattern or occurrence), or Nothing.</summary>
+        Friend Shared Function OfElement(owner As XElement) As Body
+            Dim el As XElement = owner.Element("Body")
+            Return If(el Is Nothing, Nothing, New Body(el))
+        End Function
+
         Public ReadOnly Property Shells As IEnumerable
             Get
                 Return Element.Elements("Shell").Select(Function(e) New Shell(e)).ToList()
@@ -68,26 +74,11 @@ Namespace SolidEdgeGeometry_VALRETIA
     End Class
 
     Partial Public Class Faces
-        Implements IEnumerable
-        Private ReadOnly _Faces As List(Of Face)
+        Inherits SolidEdgeFramework_VALRETIA.ElementList(Of Face)
 
         Friend Sub New(elements As IEnumerable(Of XElement))
-            _Faces = elements.Select(Function(e) New Face(e)).ToList()
+            MyBase.New(Function() elements.Select(Function(e) New Face(e)))
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _Faces.Count
-            End Get
-        End Property
-
-        Public Function Item(Index As Integer) As Face
-            Return _Faces(Index - 1)
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _Faces.GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>A face: &lt;Face id="1" type="Plane" area="m²" normal="0 0 1" point="0 0 0"/&gt;; a plane's
@@ -121,7 +112,7 @@ Namespace SolidEdgeGeometry_VALRETIA
         Private Sub GetPlane(ByRef origin As Double(), ByRef u As Double(), ByRef v As Double(), ByRef n As Double())
             If CStr(Element.Attribute("type")) <> "Plane" Then Throw New NotSupportedException("Only a planar face has a stored surface: face " & ID)
             n = Vec.Unit(Vec.Parse(CStr(Element.Attribute("normal"))))
-            Dim firstEdge As Edge = CType(Edges, Edges).Items.FirstOrDefault()
+            Dim firstEdge As Edge = CType(Edges, Edges).Cast(Of Edge)().FirstOrDefault()
             origin = If(Element.Attribute("point") IsNot Nothing, Vec.Parse(CStr(Element.Attribute("point"))), If(firstEdge Is Nothing, New Double(2) {}, firstEdge.StartPoint()))
             Vec.Axes(n, u, v)
         End Sub
@@ -130,7 +121,7 @@ Namespace SolidEdgeGeometry_VALRETIA
         Public Sub GetParamRange(ByRef MinParam As Array, ByRef MaxParam As Array)
             Dim origin As Double() = Nothing, u As Double() = Nothing, v As Double() = Nothing, n As Double() = Nothing
             GetPlane(origin, u, v, n)
-            Dim points As List(Of Double()) = CType(Edges, Edges).Items.SelectMany(Function(e) {e.StartPoint(), e.EndPoint()}).DefaultIfEmpty(origin).ToList()
+            Dim points As List(Of Double()) = CType(Edges, Edges).Cast(Of Edge)().SelectMany(Function(e) {e.StartPoint(), e.EndPoint()}).DefaultIfEmpty(origin).ToList()
             Dim us As Double() = points.Select(Function(p) Vec.Dot(Vec.Minus(p, origin), u)).ToArray()
             Dim vs As Double() = points.Select(Function(p) Vec.Dot(Vec.Minus(p, origin), v)).ToArray()
             MinParam = New Double() {us.Min(), vs.Min()}
@@ -151,21 +142,11 @@ Namespace SolidEdgeGeometry_VALRETIA
     End Class
 
     Partial Public Class Edges
-        Friend ReadOnly Items As List(Of Edge)
+        Inherits SolidEdgeFramework_VALRETIA.ElementList(Of Edge)
 
         Friend Sub New(elements As IEnumerable(Of XElement))
-            Items = elements.Select(Function(e) New Edge(e)).ToList()
+            MyBase.New(Function() elements.Select(Function(e) New Edge(e)))
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-
-        Public Function Item(Index As Integer) As Object
-            Return Items(Index - 1)
-        End Function
     End Class
 
     ''' <summary>An edge of a body, naming the faces it bounds (faces="1 2"; a face not written is left

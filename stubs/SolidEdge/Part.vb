@@ -155,26 +155,11 @@ Namespace SolidEdgePart_VALRETIA
 
     ''' <summary>The design models: &lt;Model name=".." bodyType="Normal|SheetMetal|Solid" active="true"&gt;&lt;Body .../&gt;&lt;/Model&gt;.</summary>
     Partial Public Class Models
-        Implements IEnumerable
-        Private ReadOnly _Doc As ModelDocument
+        Inherits SolidEdgeFramework_VALRETIA.ElementList(Of Model)
 
         Friend Sub New(doc As ModelDocument)
-            _Doc = doc
+            MyBase.New(Function() doc.Data.Elements("Model").Select(Function(e) New Model(doc, e)))
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _Doc.Data.Elements("Model").Count
-            End Get
-        End Property
-
-        Public Function Item(Index As Integer) As Model
-            Return New Model(_Doc, _Doc.Data.Elements("Model")(Index - 1))
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _Doc.Data.Elements("Model").Select(Function(e) New Model(_Doc, e)).GetEnumerator()
-        End Function
     End Class
 
     Partial Public Class Model
@@ -206,8 +191,7 @@ Namespace SolidEdgePart_VALRETIA
 
         Public ReadOnly Property Body As Object
             Get
-                Dim el As XElement = Element.Element("Body")
-                Return If(el Is Nothing, Nothing, New SolidEdgeGeometry_VALRETIA.Body(el))
+                Return SolidEdgeGeometry_VALRETIA.Body.OfElement(Element)
             End Get
         End Property
 
@@ -265,21 +249,11 @@ Namespace SolidEdgePart_VALRETIA
 
     ''' <summary>Flat patterns: &lt;FlatPattern features="1" cutX=".." cutY=".."&gt;&lt;Body .../&gt;&lt;/FlatPattern&gt;.</summary>
     Partial Public Class FlatPatternModels
-        Private ReadOnly _Doc As ModelDocument
+        Inherits SolidEdgeFramework_VALRETIA.ElementList(Of FlatPatternModel)
 
         Friend Sub New(doc As ModelDocument)
-            _Doc = doc
+            MyBase.New(Function() doc.Data.Elements("FlatPattern").Select(Function(e) New FlatPatternModel(e)))
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _Doc.Data.Elements("FlatPattern").Count
-            End Get
-        End Property
-
-        Public Function Item(Index As Integer) As FlatPatternModel
-            Return New FlatPatternModel(_Doc.Data.Elements("FlatPattern")(Index - 1))
-        End Function
     End Class
 
     Partial Public Class FlatPatternModel
@@ -298,8 +272,7 @@ Namespace SolidEdgePart_VALRETIA
 
         Public ReadOnly Property Body As Object
             Get
-                Dim el As XElement = Element.Element("Body")
-                Return If(el Is Nothing, Nothing, New SolidEdgeGeometry_VALRETIA.Body(el))
+                Return SolidEdgeGeometry_VALRETIA.Body.OfElement(Element)
             End Get
         End Property
 
