@@ -348,57 +348,37 @@ Namespace SolidEdgeFramework_VALRETIA
         End Function
     End Class
 
-    ''' <summary>The file properties by property set: &lt;Properties set="Custom"&gt;&lt;Property name=".." type=".."&gt;value&lt;/Property&gt;.</summary>
+    ''' <summary>The file properties by property set: &lt;Properties set="Custom"&gt;&lt;Property name=".." type=".."&gt;value&lt;/Property&gt;;
+    ''' a published variable or dimension is a custom property of its publish name, holding its value.</summary>
     Public Class PropertySets
-        Implements IEnumerable
-
         Private ReadOnly _Doc As SolidEdgeDocument
 
         Friend Sub New(doc As SolidEdgeDocument)
             _Doc = doc
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _Doc.Data.Elements("Properties").Count
-            End Get
-        End Property
-
         ''' <summary>A set by its name (any case); a missing set is created empty.</summary>
         Public Function Item(Name As String) As Properties
+            If String.Equals(Name, "Custom", StringComparison.OrdinalIgnoreCase) Then _Doc.Variables.Refresh()
+            Return New Properties(SetElement(Name))
+        End Function
+
+        Friend Function SetElement(Name As String) As XElement
             Dim el As XElement = _Doc.Data.Elements("Properties").FirstOrDefault(Function(e) String.Equals(CStr(e.Attribute("set")), Name, StringComparison.OrdinalIgnoreCase))
             If el Is Nothing Then
                 el = New XElement("Properties", New XAttribute("set", Name))
                 _Doc.Data.Add(el)
             End If
-            Return New Properties(el)
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _Doc.Data.Elements("Properties").Select(Function(e) New Properties(e)).GetEnumerator()
+            Return el
         End Function
     End Class
 
     Public Class Properties
-        Implements IEnumerable
-
         Private ReadOnly _Set As XElement
 
         Friend Sub New(el As XElement)
             _Set = el
         End Sub
-
-        Public ReadOnly Property Name As String
-            Get
-                Return CStr(_Set.Attribute("set"))
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _Set.Elements("Property").Count
-            End Get
-        End Property
 
         ''' <summary>A property by name (any case), or Nothing.</summary>
         Public Function Item(Name As String) As [Property]
@@ -413,9 +393,11 @@ Namespace SolidEdgeFramework_VALRETIA
             Return p
         End Function
 
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _Set.Elements("Property").Select(Function(e) New [Property](e)).GetEnumerator()
-        End Function
+        ''' <summary>Sets a property, adding it when missing.</summary>
+        Friend Sub SetValue(Name As String, Value As Object)
+            Dim p As [Property] = Item(Name)
+            If p Is Nothing Then Add(Name, Value) Else p.Value = Value
+        End Sub
     End Class
 
     Public Class [Property]

@@ -67,15 +67,20 @@ Namespace SolidEdgeFramework_VALRETIA
             Return v
         End Function
 
-        ''' <summary>Writes the current value of each formula into the table.</summary>
+        ''' <summary>Writes the current value of each formula into the table, and the value of each
+        ''' published variable or dimension into the custom property of its publish name.</summary>
         Friend Sub Refresh()
-            For Each el As XElement In Table.Elements("Variable").ToList()
-                If CStr(el.Attribute("formula")) <> "" Then
-                    Try
+            Dim custom As New Properties(_Doc.Properties.SetElement("Custom"))
+            For Each el As XElement In Table.Elements().ToList()
+                Try
+                    If CStr(el.Attribute("formula")) <> "" Then
                         el.SetAttributeValue("value", New variable(Me, el).Value.ToString("R", CultureInfo.InvariantCulture))
-                    Catch ex As Exception
-                    End Try
-                End If
+                    End If
+                    If CStr(el.Attribute("publish")) <> "" Then
+                        custom.SetValue(CStr(el.Attribute("publish")), Double.Parse(CStr(el.Attribute("value")), CultureInfo.InvariantCulture))
+                    End If
+                Catch ex As Exception
+                End Try
             Next
         End Sub
 

@@ -84,6 +84,10 @@ Module Program
                 doc = CType(app.Documents.Add(argument), SolidEdgeDocument)
                 events.RaiseAfterNewDocumentOpen(doc)
             Case "save"
+                If doc.Path = "" AndAlso Not TakesArgument("save", argument) Then
+                    Console.WriteLine("save: a new document needs a file name (save FILE)")
+                    Return i + 1
+                End If
                 events.RaiseBeforeDocumentSave(doc)
                 If TakesArgument("save", argument) Then doc.SaveAs(argument) Else doc.Save()
                 events.RaiseAfterDocumentSave(doc)
