@@ -92,8 +92,8 @@ Public Class PropPublisherAssemblyTests
         Assert.Contains("r.par (no write access)", messages(1))
         Assert.DoesNotContain("t.par", messages(1))
         Assert.Equal(2, messages.Count)
-        Assert.Equal(0.0785, CDbl(CustomProperty(app.Documents.GetDocument(Path.Combine(folder, "q.par")), "MassNumber")), 9)
-        Assert.Equal(Published, PropPublisherPhysicalTests.Variable(app.Documents.GetDocument(Path.Combine(folder, "sub.asm")), "Surface_Area").GetComment())
+        Assert.Equal(0.0785, CDbl(CustomProperty(app.Documents.Open(Path.Combine(folder, "q.par"), 8), "MassNumber")), 9)
+        Assert.Equal(Published, PropPublisherPhysicalTests.Variable(app.Documents.Open(Path.Combine(folder, "sub.asm"), 8), "Surface_Area").GetComment())
         ' the sub-assembly (0.002 + 0.016 + 0.003 + 0.003 m²) and the part again
         Assert.Equal(40000.0, CDbl(CustomProperty(top, "SurfaceNumber")), 6)
         Assert.Equal(7850 * 0.00025, PropPublisherPhysicalTests.Variable(top, "Mass").Value, 9)

@@ -12,7 +12,7 @@ Friend Module SE_NotManged
     Friend Function FindDraftsInFolder(SEAppl As SolidEdgeFramework_VALRETIA.Application, Folder As String, ModelPath As String) As List(Of String)
         Dim Found As New List(Of String)
         For Each DftFile In IO.Directory.GetFiles(Folder, "*.dft", IO.SearchOption.AllDirectories)
-            Dim Draft As SolidEdgeDraft_VALRETIA.DraftDocument = SEAppl.Documents.GetDocument(DftFile)
+            Dim Draft As SolidEdgeDraft_VALRETIA.DraftDocument = SEAppl.Documents.Open(DftFile, 8)
             For i = 1 To Draft.ModelLinks.Count
                 If String.Equals(Draft.ModelLinks.Item(i).FileName, ModelPath, StringComparison.OrdinalIgnoreCase) Then
                     Found.Add(DftFile)

@@ -22,7 +22,6 @@ Namespace AMS.Profile
             Try
                 If TypeOf DefaultValue Is Integer Then Return CInt(text)
                 If TypeOf DefaultValue Is Boolean Then Return CBool(text)
-                If TypeOf DefaultValue Is Double Then Return CDbl(text)
             Catch ex As InvalidCastException
                 Return DefaultValue
             End Try

@@ -27,12 +27,9 @@ Namespace SolidEdgeFramework_VALRETIA
     Partial Public Class Application
         Private _SolidEdgeTCE As SolidEdgeTCE
 
-        ''' <summary>The data-management file; when empty, the nearest DataManagement.xml in the active
-        ''' document's folder or above. Without that file the application runs without data management.</summary>
-        Public Property DataManagementFile As String = ""
-
+        ''' <summary>The data-management file: the nearest DataManagement.xml in the active document's
+        ''' folder or above. Without that file the application runs without data management.</summary>
         Friend Function DataManagementFileName() As String
-            If DataManagementFile <> "" Then Return System.IO.Path.GetFullPath(DataManagementFile)
             Dim doc As SolidEdgeDocument = TryCast(ActiveDocument, SolidEdgeDocument)
             Dim folder As DirectoryInfo = If(doc Is Nothing OrElse doc.Path = "", Nothing, New DirectoryInfo(doc.Path))
             Do While folder IsNot Nothing
@@ -105,8 +102,8 @@ Namespace SolidEdgeFramework_VALRETIA
         End Sub
 
         Private Function Text(name As String) As String
-            Dim prop As XElement = _Doc.Data.Elements("Properties").Where(Function(s) String.Equals(CStr(s.Attribute("set")), "SummaryInformation", StringComparison.OrdinalIgnoreCase)).Elements("Property").FirstOrDefault(Function(p) CStr(p.Attribute("name")) = name)
-            Return If(prop Is Nothing, "", prop.Value)
+            Dim prop As [Property] = _Doc.Properties.Item("SummaryInformation").Item(name)
+            Return If(prop Is Nothing, "", CStr(prop.Value))
         End Function
 
         Public ReadOnly Property LastSavedBy As String

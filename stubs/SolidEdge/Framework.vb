@@ -150,7 +150,6 @@ Namespace SolidEdgeFramework_VALRETIA
     ''' <summary>The open documents; a document file read for another (occurrence, model link) is
     ''' loaded once and kept, without becoming a window of its own.</summary>
     Public Class Documents
-        Implements IEnumerable
 
         Private ReadOnly _App As Application
         Private ReadOnly _Open As New List(Of SolidEdgeDocument)
@@ -167,13 +166,11 @@ Namespace SolidEdgeFramework_VALRETIA
             End Get
         End Property
 
-        Public Function Item(index As Integer) As Object
-            Return _Open(index - 1)
-        End Function
-
-        ''' <summary>Opens a document file as a window and makes it the active document.</summary>
-        Public Function Open(Filename As String) As Object
+        ''' <summary>Opens a document file as a window and makes it the active document; with
+        ''' DocRelationAutoServer (any value) only reads it, without a window.</summary>
+        Public Function Open(Filename As String, Optional DocRelationAutoServer As Object = Nothing) As Object
             Dim doc As SolidEdgeDocument = GetDocument(Filename)
+            If DocRelationAutoServer IsNot Nothing Then Return doc
             If Not _Open.Contains(doc) Then _Open.Add(doc)
             _App.ActiveDocument = doc
             Return doc
@@ -191,7 +188,7 @@ Namespace SolidEdgeFramework_VALRETIA
         End Function
 
         ''' <summary>Reads a document file once; later calls return the same object.</summary>
-        Public Function GetDocument(Filename As String) As SolidEdgeDocument
+        Friend Function GetDocument(Filename As String) As SolidEdgeDocument
             Dim full As String = System.IO.Path.GetFullPath(Filename)
             Dim doc As SolidEdgeDocument = Nothing
             If Not _Loaded.TryGetValue(full, doc) Then
@@ -211,10 +208,6 @@ Namespace SolidEdgeFramework_VALRETIA
                 _App.ActiveDocument = If(_Open.Count > 0, _Open(_Open.Count - 1), Nothing)
             End If
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _Open.GetEnumerator()
-        End Function
     End Class
 
     Partial Public Class SolidEdgeDocument

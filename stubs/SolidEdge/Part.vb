@@ -12,7 +12,6 @@ Namespace SolidEdgePart_VALRETIA
         igNormalBody = 0
         igSheetMetalBody = 1
         igSolidBody = igNormalBody
-        igConstructionBody = 3
     End Enum
 
     Public Enum PartGlobalConstants

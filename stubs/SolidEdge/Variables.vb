@@ -9,7 +9,6 @@ Namespace SolidEdgeFramework_VALRETIA
 
     ''' <summary>&lt;Variables&gt;&lt;Variable name=".." value=".." unit="1" formula=".." comment=".." publish=".."/&gt;&lt;Dimension name=".." value=".." dimensionType=".."/&gt;&lt;/Variables&gt;</summary>
     Public Class Variables
-        Implements IEnumerable
 
         Private ReadOnly _Doc As SolidEdgeDocument
 
@@ -101,16 +100,6 @@ Namespace SolidEdgeFramework_VALRETIA
                 End Function)
             Return Convert.ToDouble(New System.Data.DataTable().Compute(expression, ""), CultureInfo.InvariantCulture)
         End Function
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Table.Elements().Count
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Table.Elements().Select(Function(e) Translate(CStr(e.Attribute("name")))).GetEnumerator()
-        End Function
     End Class
 
     Public Class variable
@@ -198,10 +187,6 @@ Namespace SolidEdgeFramework_VALRETIA
 
         Public Sub SetComment(Comment As String)
             Element.SetAttributeValue("comment", Comment)
-        End Sub
-
-        Public Sub Delete()
-            Element.Remove()
         End Sub
     End Class
 
