@@ -44,17 +44,11 @@ Public Class DraftManagerTests
         Dim tool = StartDraftManager(app)
         Dim doc As Object = app.Documents.Open(WriteAssembly(NewFolder()))
         Dim rows As String() = Nothing
-        Using timer As New WinForms.Timer With {.Interval = 200}
-            AddHandler timer.Tick, Sub()
-                                       timer.Stop()
-                                       Dim dlg = WinForms.Application.OpenForms.Cast(Of WinForms.Form).Last()
-                                       rows = dlg.Controls.OfType(Of WinForms.ListView).Single().Items.Cast(Of WinForms.ListViewItem).Select(
-                                           Function(i) String.Join("|", i.SubItems.Cast(Of WinForms.ListViewItem.ListViewSubItem).Select(Function(s) s.Text))).ToArray()
-                                       dlg.Close()
-                                   End Sub
-            timer.Start()
-            tool.StartCommand(0, doc)
-        End Using
+        AnswerDialog(Sub(dlg)
+                         rows = dlg.Controls.OfType(Of WinForms.ListView).Single().Items.Cast(Of WinForms.ListViewItem).Select(
+                             Function(i) String.Join("|", i.SubItems.Cast(Of WinForms.ListViewItem.ListViewSubItem).Select(Function(s) s.Text))).ToArray()
+                         dlg.Close()
+                     End Sub, Sub() tool.StartCommand(0, doc))
 
         ' item id, revision, name, file, type, status, checkout, drawings; grease.par is non-graphic
         Assert.Equal({"||top.asm|top.asm|Model|Available||",
@@ -131,16 +125,19 @@ Public Class DraftManagerTests
         Assert.True(ToggleFilterType("Part"))
         Assert.False(FilterThisElement(a))
         FilterOn = True
-        Assert.True(FilterThisElement(a))
-        Assert.False(FilterThisElement(c))
-        Assert.False(ToggleFilterType("Part"))
-        Assert.False(FilterThisElement(a))
+        Try
+            Assert.True(FilterThisElement(a))
+            Assert.False(FilterThisElement(c))
+            Assert.False(ToggleFilterType("Part"))
+            Assert.False(FilterThisElement(a))
 
-        ' a new assembly starts with no type hidden
-        ToggleFilterType("Part")
-        AddFoundTypesInAssembly(models)
-        Assert.Empty(FilterTypes)
-        FilterOn = False
+            ' a new assembly starts with no type hidden
+            ToggleFilterType("Part")
+            AddFoundTypesInAssembly(models)
+            Assert.Empty(FilterTypes)
+        Finally
+            FilterOn = False
+        End Try
     End Sub
 
 End Class

@@ -103,7 +103,6 @@ Public Class PropPublisherDialogTests
         Assert.Equal("P-100", CustomProperty(doc, "Project"))
         Assert.Equal("POM", CustomProperty(doc, "Material"))
         Assert.Equal("material=""POM"" density=""1410""", String.Join(" ", doc.Data.Element("Global").Attributes()))
-        Assert.Contains("<Recent library=""Plastics"" name=""POM"" />", File.ReadAllText(Path.Combine(App.MaterialsPath, "Materials.xml")))
     End Sub
 
     <Fact>

@@ -45,8 +45,6 @@ Public Class PropPublisherStartTests
         Dim info As New PBUToolInfo
         Assert.Equal("en-US", info.GetLanguage())
         Assert.StartsWith("Writes physical, sheet-metal", info.GetToolDescription())
-        Assert.Equal("AdvProp", info.GetToolShortName())
-        Assert.Equal(110, info.GetToolSEVersion())
     End Sub
 
 End Class

@@ -45,4 +45,19 @@ Friend Module TestHost
         Return If(prop Is Nothing, Nothing, prop.Value)
     End Function
 
+    ''' <summary>Runs the action; the first modal dialog it opens is handed to answer.</summary>
+    Friend Sub AnswerDialog(answer As Action(Of System.Windows.Forms.Form), action As Action)
+        Using t As New System.Windows.Forms.Timer With {.Interval = 100}
+            AddHandler t.Tick, Sub()
+                                   Dim f As System.Windows.Forms.Form = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().LastOrDefault(Function(x) x.Modal)
+                                   If f IsNot Nothing Then
+                                       t.Stop()
+                                       answer(f)
+                                   End If
+                               End Sub
+            t.Start()
+            action()
+        End Using
+    End Sub
+
 End Module

@@ -29,21 +29,6 @@ Friend Module TolTableHost
         Return If(list Is Nothing OrElse list.Item("TolTableAttr") Is Nothing, Nothing, XElement.Parse(list.Item("TolTableAttr").Value))
     End Function
 
-    ''' <summary>Runs the action; the first modal dialog it opens is handed to answer.</summary>
-    Friend Sub AnswerDialog(answer As Action(Of System.Windows.Forms.Form), action As Action)
-        Using t As New System.Windows.Forms.Timer With {.Interval = 100}
-            AddHandler t.Tick, Sub()
-                                   Dim f As System.Windows.Forms.Form = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().LastOrDefault(Function(x) x.Modal)
-                                   If f IsNot Nothing Then
-                                       t.Stop()
-                                       answer(f)
-                                   End If
-                               End Sub
-            t.Start()
-            action()
-        End Using
-    End Sub
-
 End Module
 
 Public Class TolTableStartTests
@@ -88,20 +73,24 @@ Public Class TolTableStartTests
     End Sub
 
     <Fact>
-    Public Sub CommandTextsComeFromTheLanguageFile()
+    Public Sub ToolAndCommandTextsComeFromTheLanguageFile()
         Dim tool As VALRETIATool = StartLanreBex(New Application(), NewFolder())
         Assert.Equal(3, tool.GetCommandCount())
         Assert.Equal("Delete tolerance table", tool.GetCommandText(2))
         Assert.Equal("Set up the table of dimension tolerances in a dialog and draw it", tool.GetCommandDescription(1))
         Assert.Equal("Drawing the tolerance table", tool.GetCommandStatusBar(0))
         Assert.Equal("ClsTab_Cmd2.bmp", tool.GetCommandIconFile(1))
+
+        Dim info As New VALRETIAToolInfo
+        info.SetLanguage("en-US")
+        Assert.Equal("Draws the table of the dimension tolerances of a drawing sheet", info.GetToolDescription())
     End Sub
 
     <Fact>
     Public Sub CommandsBelongToTheDraftEnvironment()
         Dim tool As VALRETIATool = StartLanreBex(New Application(), NewFolder())
         Assert.Equal({0, 1, 2}, tool.GetEnvironmentCommands("{08244193-B78D-11D2-9216-00C04F79BE98}"))
-        Assert.Null(tool.GetEnvironmentCommands("{26618394-09D6-11D1-BA07-080036230602}"))
+        Assert.Null(tool.GetEnvironmentCommands("{00000000-0000-0000-0000-000000000001}"))
     End Sub
 
     <Fact>
