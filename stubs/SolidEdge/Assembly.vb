@@ -79,7 +79,7 @@ Namespace SolidEdgeAssembly_VALRETIA
 
         Public ReadOnly Property OccurrenceFileName As String
             Get
-                Return System.IO.Path.GetFullPath(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(_Asm.FullName), CStr(Element.Attribute("file"))))
+                Return SolidEdgeDocument.FileBeside(_Asm.FullName, CStr(Element.Attribute("file")))
             End Get
         End Property
 

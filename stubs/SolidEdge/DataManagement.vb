@@ -72,7 +72,7 @@ Namespace SolidEdgeFramework_VALRETIA
             Return Directory.GetFiles(library, "*", SearchOption.AllDirectories).Where(
                 Function(f) {".dft", ".asm"}.Contains(System.IO.Path.GetExtension(f).ToLowerInvariant()) AndAlso
                     XElement.Load(f).Elements().Where(Function(e) e.Name = "ModelLink" OrElse e.Name = "Occurrence").Any(
-                        Function(e) String.Equals(System.IO.Path.GetFullPath(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(f), CStr(e.Attribute("file")))), model, StringComparison.OrdinalIgnoreCase))).ToArray()
+                        Function(e) String.Equals(SolidEdgeDocument.FileBeside(f, CStr(e.Attribute("file"))), model, StringComparison.OrdinalIgnoreCase))).ToArray()
         End Function
     End Class
 

@@ -178,7 +178,7 @@ Namespace SolidEdgeDraft_VALRETIA
 
         Public ReadOnly Property FileName As String
             Get
-                Return System.IO.Path.GetFullPath(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(_Doc.FullName), CStr(Element.Attribute("file"))))
+                Return SolidEdgeDocument.FileBeside(_Doc.FullName, CStr(Element.Attribute("file")))
             End Get
         End Property
 

@@ -195,13 +195,13 @@ Namespace SolidEdgeDraft_VALRETIA
 
         Public ReadOnly Property SheetWidth As Double
             Get
-                Return SheetObject.Number(_Sheet, "width")
+                Return SolidEdgeDocument.Number(_Sheet, "width")
             End Get
         End Property
 
         Public ReadOnly Property SheetHeight As Double
             Get
-                Return SheetObject.Number(_Sheet, "height")
+                Return SolidEdgeDocument.Number(_Sheet, "height")
             End Get
         End Property
     End Class
@@ -244,13 +244,13 @@ Namespace SolidEdgeFrameworkSupport_VALRETIA
 
         Public ReadOnly Property UpperTolerance As Double
             Get
-                Return SheetObject.Number(Element, "upperTolerance")
+                Return SolidEdgeDocument.Number(Element, "upperTolerance")
             End Get
         End Property
 
         Public ReadOnly Property LowerTolerance As Double
             Get
-                Return SheetObject.Number(Element, "lowerTolerance")
+                Return SolidEdgeDocument.Number(Element, "lowerTolerance")
             End Get
         End Property
 
@@ -271,9 +271,6 @@ Namespace SolidEdgeFrameworkSupport_VALRETIA
             Element = el
         End Sub
 
-        Friend Shared Function Number(el As XElement, name As String) As Double
-            Return Double.Parse(CStr(If(el.Attribute(name), New XAttribute(name, "0"))), CultureInfo.InvariantCulture)
-        End Function
 
         Friend Shared Function NumberText(value As Double) As String
             Return value.ToString("0.#########", CultureInfo.InvariantCulture)
@@ -330,7 +327,7 @@ Namespace SolidEdgeFrameworkSupport_VALRETIA
         ''' <summary>The line width in metres.</summary>
         Public Property Width As Double
             Get
-                Return Number(Element, "width")
+                Return SolidEdgeDocument.Number(Element, "width")
             End Get
             Set(value As Double)
                 Element.SetAttributeValue("width", NumberText(value))
@@ -375,7 +372,7 @@ Namespace SolidEdgeFrameworkSupport_VALRETIA
 
         Public Property HorizontalAlignment As Integer
             Get
-                Return CInt(Number(Element, "alignment"))
+                Return CInt(SolidEdgeDocument.Number(Element, "alignment"))
             End Get
             Set(value As Integer)
                 Element.SetAttributeValue("alignment", value)
@@ -394,7 +391,7 @@ Namespace SolidEdgeFrameworkSupport_VALRETIA
         ''' <summary>The text height in metres.</summary>
         Public Property TextSize As Double
             Get
-                Return Number(Element, "size")
+                Return SolidEdgeDocument.Number(Element, "size")
             End Get
             Set(value As Double)
                 Element.SetAttributeValue("size", NumberText(value))

@@ -330,6 +330,17 @@ Namespace SolidEdgeFramework_VALRETIA
             Application.Documents.Close(Me)
         End Sub
 
+        ''' <summary>A number attribute (invariant culture); 0 when the element or attribute is missing.</summary>
+        Friend Shared Function Number(el As XElement, name As String) As Double
+            Dim att As XAttribute = If(el Is Nothing, Nothing, el.Attribute(name))
+            Return If(att Is Nothing, 0, Double.Parse(att.Value, CultureInfo.InvariantCulture))
+        End Function
+
+        ''' <summary>The full name of a file given relative to the folder of another.</summary>
+        Friend Shared Function FileBeside(file As String, relative As String) As String
+            Return System.IO.Path.GetFullPath(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(file), relative))
+        End Function
+
         ''' <summary>A child element of the document, created when asked to.</summary>
         Friend Function Section(name As String, Optional create As Boolean = True) As XElement
             Dim el As XElement = Data.Element(name)

@@ -112,11 +112,6 @@ Namespace SolidEdgePart_VALRETIA
             Models.Item(1).ComputePhysicalProperties(density, accuracy, volume, area, mass, unused, unused, unused, unused, unused, unused, achieved, status)
         End Sub
 
-        ''' <summary>A number attribute (invariant culture); 0 when the element or attribute is missing.</summary>
-        Friend Shared Function Number(el As XElement, name As String) As Double
-            Dim att As XAttribute = If(el Is Nothing, Nothing, el.Attribute(name))
-            Return If(att Is Nothing, 0, Double.Parse(att.Value, CultureInfo.InvariantCulture))
-        End Function
 
         Private Shared ReadOnly GlobalNames As String() = {"", "density", "accuracy", "material"}
 
@@ -198,7 +193,7 @@ Namespace SolidEdgePart_VALRETIA
         Friend ReadOnly Property IsUpToDate As Boolean
             Get
                 Dim computed As XElement = Element.Element("PhysicalProperties")
-                Return computed IsNot Nothing AndAlso ModelDocument.Number(computed, "density") = ModelDocument.Number(_Doc.Section("Global", False), "density")
+                Return computed IsNot Nothing AndAlso SolidEdgeDocument.Number(computed, "density") = SolidEdgeDocument.Number(_Doc.Section("Global", False), "density")
             End Get
         End Property
 
@@ -207,21 +202,21 @@ Namespace SolidEdgePart_VALRETIA
         Public Sub GetPhysicalProperties(ByRef Status As Integer, ByRef Density As Double, ByRef Accuracy As Double, ByRef Volume As Double, ByRef Area As Double, ByRef Mass As Double, ByRef CenterOfGravity As Array, ByRef CenterOfVolume As Array, ByRef GlobalMoments As Array, ByRef PrincipalMoments As Array, ByRef PrincipalAxes As Array, ByRef RadiiOfGyration As Array, ByRef RelativeAccuracyAchieved As Double)
             Dim computed As XElement = Element.Element("PhysicalProperties")
             Status = If(IsUpToDate, 1, 0)
-            Density = ModelDocument.Number(_Doc.Section("Global", False), "density")
-            Accuracy = ModelDocument.Number(_Doc.Section("Global", False), "accuracy")
-            RelativeAccuracyAchieved = ModelDocument.Number(computed, "accuracy")
-            Volume = ModelDocument.Number(computed, "volume")
-            Area = ModelDocument.Number(computed, "area")
-            Mass = ModelDocument.Number(computed, "mass")
+            Density = SolidEdgeDocument.Number(_Doc.Section("Global", False), "density")
+            Accuracy = SolidEdgeDocument.Number(_Doc.Section("Global", False), "accuracy")
+            RelativeAccuracyAchieved = SolidEdgeDocument.Number(computed, "accuracy")
+            Volume = SolidEdgeDocument.Number(computed, "volume")
+            Area = SolidEdgeDocument.Number(computed, "area")
+            Mass = SolidEdgeDocument.Number(computed, "mass")
         End Sub
 
         ''' <summary>Computes mass = density (kg/m³) x the model's volume (m³); the area is the model's
         ''' (m², else the sum of its body's face areas). The result is kept in the model as
         ''' &lt;PhysicalProperties density accuracy volume area mass/&gt;.</summary>
         Public Sub ComputePhysicalProperties(ByRef Density As Double, ByRef Accuracy As Double, ByRef Volume As Double, ByRef Area As Double, ByRef Mass As Double, ByRef CenterOfGravity As Array, ByRef CenterOfVolume As Array, ByRef GlobalMoments As Array, ByRef PrincipalMoments As Array, ByRef PrincipalAxes As Array, ByRef RadiiOfGyration As Array, ByRef RelativeAccuracyAchieved As Double, ByRef Status As Integer)
-            Volume = ModelDocument.Number(Element, "volume")
-            Area = If(Element.Attribute("area") IsNot Nothing, ModelDocument.Number(Element, "area"),
-                      Element.Elements("Body").Descendants("Face").Sum(Function(f) ModelDocument.Number(f, "area")))
+            Volume = SolidEdgeDocument.Number(Element, "volume")
+            Area = If(Element.Attribute("area") IsNot Nothing, SolidEdgeDocument.Number(Element, "area"),
+                      Element.Elements("Body").Descendants("Face").Sum(Function(f) SolidEdgeDocument.Number(f, "area")))
             Mass = Density * Volume
             RelativeAccuracyAchieved = Accuracy
             Element.SetElementValue("PhysicalProperties", Nothing)

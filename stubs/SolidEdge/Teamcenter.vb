@@ -39,7 +39,7 @@ Namespace SolidEdgeFramework_VALRETIA
             Get
                 Dim fileName As String = _App.DataManagementFileName()
                 If fileName = "" Then Return ""
-                Return System.IO.Path.GetFullPath(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(fileName), If(CStr(Data.Attribute("cache")), ".")))
+                Return SolidEdgeDocument.FileBeside(fileName, If(CStr(Data.Attribute("cache")), "."))
             End Get
         End Property
 
