@@ -17,7 +17,7 @@ Public Class VALRETIAToolInfo
     Friend Shared Function LoadNls(ByVal Culture As String) As VALRETIA.Framework.Text.NLS
         Dim Nls As New VALRETIA.Framework.Text.NLS
         Nls.AppName = "DraftMgr"
-        Nls.LangFilePath = IO.Path.Combine(My.Application.Info.DirectoryPath, "Languages")
+        Nls.LangFilePath = ToolBase.GetLanguageSource(My.Application.Info.DirectoryPath)
         Nls.Language = Culture
         If Nls.LastError <> "" AndAlso Culture <> "en-US" Then
             Nls.Language = "en-US"
