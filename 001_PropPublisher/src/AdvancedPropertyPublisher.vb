@@ -147,9 +147,9 @@ Public Class VALRETIATool
     Public Function TerminateTool() As Boolean _
                                     Implements PBUToolInterfaces1.IPBUTool.TerminateTool
 
-        ' User changes are saved before the options object is released, which is only possible
-        ' while _ToolOptions still exists.
-        _ToolOptions.SaveMyUserChanges()
+        ' User changes are saved before the options object is released; a start without a
+        ' global path made no options object.
+        If _ToolOptions IsNot Nothing Then _ToolOptions.SaveMyUserChanges()
         _ToolOptions = Nothing
 
         g_SEApp = Nothing
@@ -160,6 +160,7 @@ Public Class VALRETIATool
         ' Decrease SE Applicationclass counter
         _SEApplication = Nothing
 
+        Return True
     End Function
 
     Public Function GetCommandCount() As Integer _

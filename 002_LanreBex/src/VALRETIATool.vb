@@ -264,9 +264,9 @@ Public Class VALRETIATool
     ''' Clear Resources
     ''' </summary>
     Public Function TerminateTool() As Boolean Implements IPBUTool.TerminateTool
-        ' User changes are saved before any reference is dropped. Afterwards GetCommandCount
-        ' returns 0.
-        _ToolOptions.SaveMyUserChanges()
+        ' User changes are saved before any reference is dropped; a start without a global path
+        ' made no options object. Afterwards GetCommandCount returns 0.
+        If _ToolOptions IsNot Nothing Then _ToolOptions.SaveMyUserChanges()
         _CommandTexts = Nothing
         _CommandToolTips = Nothing
         _CommandStatusTexts = Nothing
