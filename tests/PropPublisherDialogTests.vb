@@ -106,6 +106,22 @@ Public Class PropPublisherDialogTests
     End Sub
 
     <Fact>
+    Public Sub CancelKeepsTheMaterialAfterAnotherDocumentsOkChangedIt()
+        Dim first As SolidEdgeDocument = CType(App.Documents.Open(WriteDocument(Folder, "a.par", "<Document type='Part'><Global material='Steel'/></Document>")), SolidEdgeDocument)
+        SaveWithDialog(first, Sub(dialog)
+                                  Field(dialog, 0).Text = "A"
+                                  CType(Field(dialog, 2), ComboBox).SelectedItem = "Aluminium"
+                                  dialog.BtnOK.PerformClick()
+                              End Sub)
+        Dim second As SolidEdgeDocument = CType(App.Documents.Open(WriteDocument(Folder, "b.par", "<Document type='Part'><Global material='Steel' density='7850'/></Document>")), SolidEdgeDocument)
+
+        SaveWithDialog(second, Sub(dialog) dialog.BtnCancel.PerformClick())
+
+        Assert.Equal("Aluminium", CStr(first.Data.Element("Global").Attribute("material")))
+        Assert.Equal("material=""Steel"" density=""7850""", String.Join(" ", second.Data.Element("Global").Attributes()))
+    End Sub
+
+    <Fact>
     Public Sub OkWithAnEmptyMandatoryFieldIsRefusedUntilItIsFilled()
         Dim doc As SolidEdgeDocument = CType(App.Documents.Open(WriteDocument(Folder, "plate.par",
             "<Document type='Part'><Properties set='SummaryInformation'><Property name='Title'>Plate</Property></Properties></Document>")), SolidEdgeDocument)

@@ -143,7 +143,9 @@ Friend Module SE_AskProperties
             UserDialog.GConfigMain = GConfig.GlobalConfigMain
             UserDialog.GConfigExt = GConfig.GlobalConfigExtended
             ' SaveFormSpecialValues follows only a shown dialog, so author, material and
-            ' IsFirstSave change only then.
+            ' IsFirstSave change only then. The new material starts as the document's, so Cancel
+            ' keeps it.
+            sNewMaterial = sOldMaterial
             UserDialog.ShowDialog()
 
             'Anpassen der Werte aus dem Dialog
