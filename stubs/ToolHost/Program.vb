@@ -12,6 +12,7 @@ Module Program
     Private Class LoadedTool
         Public ShortName As String
         Public Tool As IPBUTool
+        Public Initialized As Boolean
     End Class
 
     Function Main(args As String()) As Integer
@@ -62,11 +63,12 @@ Module Program
         Console.WriteLine("Tool " & info.GetToolShortName() & ": " & info.GetToolName())
         Console.WriteLine("  " & info.GetToolDescription())
         Dim appObject As Object = app
-        Console.WriteLine("InitializeToolEx: " & tool.InitializeToolEx(language, appObject, globalPath))
+        Dim initialized As Boolean = tool.InitializeToolEx(language, appObject, globalPath)
+        Console.WriteLine("InitializeToolEx: " & initialized)
         For c As Short = 0 To CShort(tool.GetCommandCount() - 1)
             Console.WriteLine("  Command " & c & ": " & tool.GetCommandText(c))
         Next
-        Return New LoadedTool With {.ShortName = info.GetToolShortName(), .Tool = tool}
+        Return New LoadedTool With {.ShortName = info.GetToolShortName(), .Tool = tool, .Initialized = initialized}
     End Function
 
     ''' <summary>Runs the step at args(i) and returns the index of the next one.</summary>
@@ -100,7 +102,13 @@ Module Program
             Case "command"
                 Dim tool As LoadedTool = tools.First(Function(t) t.ShortName = argument)
                 Dim docObject As Object = doc
-                tool.Tool.StartCommand(CShort(args(i + 2)), docObject)
+                Dim index As Short = CShort(args(i + 2))
+                ' The framework offers a command only when its tool initialized and enables it.
+                If tool.Initialized AndAlso tool.Tool.GetUpdatedUICommand(index) <> 0 Then
+                    tool.Tool.StartCommand(index, docObject)
+                Else
+                    Console.WriteLine("command " & index & " is not available")
+                End If
                 Return i + 3
             Case "close"
                 doc.Close()
