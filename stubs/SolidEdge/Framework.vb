@@ -215,6 +215,8 @@ Namespace SolidEdgeFramework_VALRETIA
         Friend NewName As String
         Private _Variables As Variables
         Private _Properties As PropertySets
+        ''' <summary>True once the content changed in memory after it was read or saved.</summary>
+        Private _Changed As Boolean
 
         ''' <summary>The document's file content; every object of the document reads and writes it.</summary>
         Public ReadOnly Property Data As XElement
@@ -223,6 +225,7 @@ Namespace SolidEdgeFramework_VALRETIA
             Me.Application = app
             Data = root
             _FullName = fullName
+            AddHandler root.Changed, Sub(sender, e) _Changed = True
         End Sub
 
         Friend Shared Function Create(app As Application, root As XElement, fullName As String) As SolidEdgeDocument
@@ -323,7 +326,16 @@ Namespace SolidEdgeFramework_VALRETIA
             Dim full As String = System.IO.Path.GetFullPath(NewName)
             ToXml().Save(full)
             _FullName = full
+            _Changed = False
             Application.Documents.Register(Me)
+            ' An assembly is saved together with the documents under it that changed in memory.
+            Dim asm As SolidEdgeAssembly_VALRETIA.AssemblyDocument = TryCast(Me, SolidEdgeAssembly_VALRETIA.AssemblyDocument)
+            If asm Is Nothing Then Return
+            For Each occ As SolidEdgeAssembly_VALRETIA.Occurrence In asm.Occurrences
+                If Not System.IO.File.Exists(occ.OccurrenceFileName) Then Continue For
+                Dim doc As SolidEdgeDocument = CType(occ.OccurrenceDocument, SolidEdgeDocument)
+                If doc._Changed AndAlso Not doc.ReadOnly Then doc.Save()
+            Next
         End Sub
 
         Public Sub Close()
@@ -380,13 +392,18 @@ Namespace SolidEdgeFramework_VALRETIA
     Public Class Properties
         Private ReadOnly _Set As XElement
 
+        ''' <summary>The standard properties every document's SummaryInformation set has, empty when unset.</summary>
+        Private Shared ReadOnly SummaryNames As String() = {"Title", "Subject", "Author", "Keywords", "Comments", "Template", "LastSavedBy", "RevisionNumber"}
+
         Friend Sub New(el As XElement)
             _Set = el
         End Sub
 
-        ''' <summary>A property by name (any case), or Nothing.</summary>
+        ''' <summary>A property by name (any case), or Nothing; a missing standard summary property is added empty.</summary>
         Public Function Item(Name As String) As [Property]
             Dim el As XElement = _Set.Elements("Property").FirstOrDefault(Function(e) String.Equals(CStr(e.Attribute("name")), Name, StringComparison.OrdinalIgnoreCase))
+            If el Is Nothing AndAlso String.Equals(CStr(_Set.Attribute("set")), "SummaryInformation", StringComparison.OrdinalIgnoreCase) _
+                AndAlso SummaryNames.Contains(Name, StringComparer.OrdinalIgnoreCase) Then Return Add(Name, "")
             Return If(el Is Nothing, Nothing, New [Property](el))
         End Function
 
