@@ -70,6 +70,11 @@ Public Class TolTableStartTests
         Dim docObject As Object = doc
         tool.StartCommand(0, docObject)
         Assert.Null(SavedSettings(doc.ActiveSheet))
+
+        ' a start without an application has no global path: with no options from an earlier start
+        ' in the process, it fails
+        GetType(VALRETIATool).GetField("_ToolOptions", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        Assert.False(New VALRETIATool().InitializeTool("en-US", Nothing))
     End Sub
 
     <Fact>

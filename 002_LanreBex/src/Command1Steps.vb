@@ -66,11 +66,13 @@ Friend Class Command1Steps
                             DraftDoc = CType(VALRETIATool.SEApplication.ActiveDocument, SolidEdgeDraft_VALRETIA.DraftDocument)
                             ActSheet = DraftDoc.ActiveSheet
                             ' Reads the area of the table already on the sheet. A failure is
-                            ' ignored, and the sheet reference is released in any case.
+                            ' ignored, and the sheet and document references are released in any
+                            ' case.
                             TolTabelle.SETable.GetExistingTableArea(ActSheet)
                         Catch ex As Exception
                         Finally
                             ToolBase.ReleaseCOM(ActSheet)
+                            ToolBase.ReleaseCOM(DraftDoc)
                         End Try
                     End If
                 Else

@@ -181,8 +181,8 @@ Public Class VALRETIATool
         Else
 
             ' With an application and no GlobalPath, loading stops here before any command text is
-            ' read.
-            If Not _SEApplication Is Nothing Then
+            ' read. Without one it stops as well unless an earlier start made the options.
+            If Not _SEApplication Is Nothing Or _ToolOptions Is Nothing Then
                 Return False
             End If
         End If
