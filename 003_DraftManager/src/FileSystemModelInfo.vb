@@ -47,7 +47,10 @@ Friend Class FileSystemModelInfo
                     MyBase.ItemName = MyBase.ModelFile.FileName
                 End If
             Catch ex As Exception
-
+                ' A summary that cannot be read is shown as for a document that is not open.
+                MyBase.ItemID = "?"
+                MyBase.RevID = "?"
+                MyBase.ItemName = MyBase.ModelFile.FileName
             End Try
 
         Else
