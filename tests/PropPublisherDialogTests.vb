@@ -14,12 +14,14 @@ Public Class PropDialogFixture
                 New String() {"ToolOptions", "EnablePropertyDialog", "True"},
                 New String() {"PropDialog", "TitleWidth", "150"}, New String() {"PropDialog", "FieldWidth", "250"},
                 New String() {"PropDialog", "PropertyName1", "SummaryInformation|Title"}, New String() {"PropDialog", "PropertyAlias1", "Title"},
-                New String() {"PropDialog", "PropertyMadatory1", "1"},
+                New String() {"PropDialog", "PropertyMadatory1", "1"}, New String() {"PropDialog", "PropertyOption1", "NOASM"},
                 New String() {"PropDialog", "PropertyName2", "Custom|Number"}, New String() {"PropDialog", "PropertyAlias2", "Part number"},
+                New String() {"PropDialog", "PropertyOption2", "NOASM"},
                 New String() {"PropDialog", "PropertyName3", "Custom|Material"}, New String() {"PropDialog", "PropertyAlias3", "Material"},
                 New String() {"PropDialog", "PropertyOption3", "MATERIAL"},
                 New String() {"PropDialog", "PropertyName4", "Custom|Project"}, New String() {"PropDialog", "PropertyAlias4", "Project"},
-                New String() {"PropDialog", "PropertyDefault4", "P-100"}, New String() {"PropDialog", "PropertyOption4", "NOASM;NODFT"}}
+                New String() {"PropDialog", "PropertyDefault4", "P-100"}, New String() {"PropDialog", "PropertyOption4", "NOASM;NODFT"},
+                New String() {"PropDialog", "PropertyName5", "NoCollection"}}
             SetPreference(Folder, "AdvProp.ini", entry(0), entry(1), entry(2))
         Next
         App.MaterialsPath = Path.Combine(Folder, "Materials")
@@ -165,6 +167,15 @@ Public Class PropPublisherDialogTests
         Assert.Equal("Shaft", doc.Properties.Item("SummaryInformation").Item("Title").Value)
         Assert.Equal("4711", CustomProperty(doc, "Number"))
         Assert.Null(CustomProperty(doc, "Material"))
+
+        ' in an assembly every field is disabled: the dialog still opens and closes with OK
+        Dim asm As SolidEdgeDocument = CType(App.Documents.Open(WriteDocument(Folder, "shaft.asm", "<Document type='Assembly'/>")), SolidEdgeDocument)
+        Dim enabled As Boolean = True
+        Assert.Equal(0, SaveWithDialog(asm, Sub(dialog)
+                                                 enabled = Field(dialog, 0).Enabled
+                                                 dialog.BtnOK.PerformClick()
+                                             End Sub))
+        Assert.False(enabled)
     End Sub
 
 End Class

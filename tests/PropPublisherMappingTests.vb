@@ -21,7 +21,7 @@ Public Class PropPublisherMappingTests
         Dim app As New Application()
         StartWithMappings(app, PropPublisher.Tool_Commons.GetUserName().ToUpper() & ";John Doe",
                           "Custom|Status|Released", "Custom|Drawing:<Custom|Number>-<SummaryInformation|Title>",
-                          "", "Short:<(STDP1)Custom|Size>/<(STDP2)Custom|Size>/<Number>")
+                          "", "Short:<(STDP1)Custom|Size>/<(STDP2)Custom|Size>/<(STDP1)Custom|Number>")
         Dim doc As SolidEdgeDocument = CType(app.Documents.Add("Part"), SolidEdgeDocument)
         app.ApplicationEvents.RaiseAfterActiveDocumentChange(doc)
         doc.Properties.Item("SummaryInformation").Add("Title", "Bracket")
@@ -35,12 +35,24 @@ Public Class PropPublisherMappingTests
         Assert.Equal("John Doe", doc.Properties.Item("SummaryInformation").Item("Author").Value)
         Assert.Equal("4711-Bracket", CustomProperty(doc, "Drawing"))
         Assert.Equal("AB/12/4711", CustomProperty(doc, "Short"))
+
+        ' mapping on without rules: the author is still set, and the rules of the last start are gone
+        Dim bare As New Application()
+        StartWithMappings(bare, PropPublisher.Tool_Commons.GetUserName().ToUpper() & ";John Doe")
+        Dim plain As SolidEdgeDocument = CType(bare.Documents.Add("Part"), SolidEdgeDocument)
+        bare.ApplicationEvents.RaiseAfterActiveDocumentChange(plain)
+        plain.Properties.Item("Custom").Add("Number", "4711")
+        plain.Properties.Item("Custom").Add("Size", "AB - 12")
+        bare.ApplicationEvents.RaiseBeforeDocumentSave(plain)
+        Assert.Equal("John Doe", plain.Properties.Item("SummaryInformation").Item("Author").Value)
+        Assert.Null(CustomProperty(plain, "Short"))
     End Sub
 
     <Fact>
     Public Sub FilePropertiesCommandAppliesOnlyRulesWhoseKeyMatches()
         Dim app As New Application()
         Dim folder As String = StartWithMappings(app, "someone-else;Other Name",
+                          "Status", ":<Number>",
                           "Custom|Status|Released", "Custom|Released:<Number>",
                           "Status", "Custom|AnyStatus:<Number>/<Status>",
                           "Custom|Status|", "Custom|EmptyStatus:<Number>",

@@ -32,8 +32,11 @@ Public Class PropPublisherPhysicalTests
     End Function
 
     ''' <summary>Starts the tool with sheet-metal calculation on, opens the document and saves it.</summary>
-    Private Shared Function SaveWithSheetMetalOn(name As String, xml As String) As SolidEdgeDocument
+    Private Shared Function SaveWithSheetMetalOn(name As String, xml As String, ParamArray emptySheetMetalOptions As String()) As SolidEdgeDocument
         Dim folder As String = NewFolder()
+        For Each entry As String In emptySheetMetalOptions
+            SetPreference(folder, "AdvProp.ini", "SheetMetalOptions", entry, "")
+        Next
         SetPreference(folder, "AdvProp.ini", "ToolOptions", "EnableSheetMetalCalculation", "True")
         SetPreference(folder, "AdvProp.ini", "ToolOptions", "VelocityUnit", "mm/min")
         SetPreference(folder, "AdvProp.ini", "ToolOptions", "TimeUnit", "min")
@@ -91,6 +94,11 @@ Public Class PropPublisherPhysicalTests
         Assert.Equal(123.4, CDbl(CustomProperty(doc, "VolumeNumber")), 9)
         Assert.Equal(16123.5, CDbl(CustomProperty(doc, "SurfaceNumber")), 9)
         Assert.Equal("4", CustomProperty(doc, "__PAP_Phys_Version"))
+
+        ' a material lighter than water: 900 kg/m³ x 0.0001234 m³
+        Dim plastic As SolidEdgeDocument = CType(app.Documents.Open(WriteDocument(folder, "plastic.par", Block.Replace("7850", "900"))), SolidEdgeDocument)
+        app.ApplicationEvents.RaiseBeforeDocumentSave(plastic)
+        Assert.Equal(0.11106, Variable(plastic, "Mass").Value, 9)
     End Sub
 
     <Fact>
@@ -145,6 +153,16 @@ Public Class PropPublisherPhysicalTests
         Assert.Equal(2.0, CDbl(CustomProperty(doc, "MaterialstärkeNumber")), 9)
         Assert.Equal(0.196721, Variable(doc, "Mass").Value, 9)
         Assert.Equal("7", CustomProperty(doc, "__PAP_Phys_Version"))
+
+        ' the flat size alone is still measured
+        Dim sizeOnly As SolidEdgeDocument = SaveWithSheetMetalOn("size.psm", SheetMetal(1), "BendsVariableName", "BendsPropertyNumberName",
+            "MaxBendLengthVariableName", "MaxBendLengthPropertyNumberName", "CutLengthVariableName", "CutLengthPropertyNumberName")
+        Assert.Null(sizeOnly.Variables.Translate("CutLength"))
+        Assert.Equal(130.0, CDbl(CustomProperty(sizeOnly, "Abwicklung_x_SchnittgrößeNumber")), 9)
+
+        ' a flat without a body cannot be measured: no cut length is published
+        Dim noBody As SolidEdgeDocument = SaveWithSheetMetalOn("nobody.psm", SheetMetal(1, "<FlatPattern features='1' cutX='0.13' cutY='0.1'/>"))
+        Assert.Null(noBody.Variables.Translate("CutLength"))
     End Sub
 
     <Fact>

@@ -13,6 +13,7 @@ Public Class PropPublisherRulesTests
 
         e.PropValName = "Other:x"
         Assert.Equal(6, e.ValueRoundDecimals)
+        Assert.False(e.PropertyValueDelete)
 
         e.PropValName = "custom|Title"
         Assert.False(e.Valid)
@@ -34,6 +35,8 @@ Public Class PropPublisherRulesTests
         Dim deleted As New VarSplitElement("!Len;!Length", ";"c)
         Assert.True(deleted.VariableDelete)
         Assert.True(deleted.PropertyUOMDelete)
+        deleted.VariableName = "Len"
+        Assert.False(deleted.VariableDelete)
     End Sub
 
     <Fact>

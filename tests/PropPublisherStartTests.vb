@@ -38,6 +38,10 @@ Public Class PropPublisherStartTests
         Dim tool As New VALRETIATool
         Dim appObject As Object = app
         Assert.False(tool.InitializeToolEx("en-US", appObject, ""))
+
+        ' without an application either, once no earlier start left options behind
+        tool.TerminateTool()
+        Assert.False(tool.InitializeTool("en-US", Nothing))
     End Sub
 
     <Fact>

@@ -122,8 +122,9 @@ Public Class VALRETIATool
             End If
         Else
             ' With a Solid Edge application and no global path, initialization stops here, before
-            ' language-independent options are loaded.
-            If SEApplication IsNot Nothing Then Return False
+            ' language-independent options are loaded. Without one it stops as well unless an
+            ' earlier start made the options.
+            If SEApplication IsNot Nothing Or _ToolOptions Is Nothing Then Return False
         End If
 
         g_Logging.WriteLog("TOOL", 0, _
@@ -809,6 +810,7 @@ Public Class SplitElement
             ' getter returns.
             _PRawValName = value.Trim
             _PValName = _PRawValName
+            _PValDelete = False
             If _PRawValName.StartsWith("!") Then
                 _PValDelete = True
                 _PValName = _PRawValName.Substring(1)
@@ -1032,6 +1034,7 @@ Public Class VarSplitElement
             ' VariableEnabled false.
             _VRawName = value.Trim
             _VName = _VRawName
+            _VDelete = False
             If _VRawName.StartsWith("!") Then
                 _VDelete = True
                 _VName = _VRawName.Substring(1)

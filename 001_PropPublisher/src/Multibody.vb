@@ -181,7 +181,7 @@ Class Multibody
             Next
 
             If ModelCount > 0 Then
-                If FlatPatternModels.Count >= ModelCount Then
+                If SheetModels.Count >= ModelCount Then
                     ThisFlatPattern = FlatPatternModels.Item(ModelCount)
                     ' The body name is read from the model at the same index as the chosen flat
                     ' pattern.

@@ -80,7 +80,8 @@ Friend Class PropDialog
     Private Sub PropDialog_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         Focus()
         g_Logging.WriteLog("DIAL", 3, "Form shown")
-        For rowindex As Integer = 0 To InnerTableLayout.RowCount - 1
+        ' The last row holds no field.
+        For rowindex As Integer = 0 To InnerTableLayout.RowCount - 2
             Dim ctr As Control = InnerTableLayout.GetControlFromPosition(1, rowindex)
             If ctr.CanFocus Then
                 ctr.Focus()
@@ -328,8 +329,11 @@ Friend Class PropDialog
         LblFileInfo.Text = SE_AskProperties.DialogData.sCurrentFile
         LblUserInfo.Text = VALRETIATool.MyNls.GetNLString("PropertyDialog.UserInfo", nlsRef, SE_AskProperties.DialogData.sFileAutorName, SE_AskProperties.DialogData.sCalculatedAutorName)
 
-        ctrlFromTable = InnerTableLayout.GetControlFromPosition(1, FirstEnabled)
-        ctrlFromTable.Focus()
+        ' With every field disabled for this document type, no field takes the focus.
+        If FirstEnabled >= 0 Then
+            ctrlFromTable = InnerTableLayout.GetControlFromPosition(1, FirstEnabled)
+            ctrlFromTable.Focus()
+        End If
 
     End Sub
 
@@ -551,7 +555,8 @@ Friend Class PropDialog
 
     Private Sub CboMaterial_DrawItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs)
         ' Entries starting with "--" are drawn in coral without background or focus rectangle, so
-        ' they do not look selectable.
+        ' they do not look selectable. With no item selected there is nothing to draw.
+        If e.Index < 0 Then Exit Sub
         If IsItemDisabled(CboMaterial.Items(e.Index).ToString) Then
             e.Graphics.DrawString(CboMaterial.Items(e.Index).ToString, myFont, Brushes.Coral, e.Bounds)
         Else

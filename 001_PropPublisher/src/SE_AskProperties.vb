@@ -82,7 +82,7 @@ Friend Module SE_AskProperties
                                      "Std. Color: " & DialogData.StdColor & ", " & "Mand.Color: " & DialogData.MandColor)
             g_Logging.WriteLog("CONF", 0, 0, "Flags: R= Value required, D= in Draft, A= in Assembly, F= copy from filename, M= Material")
 
-            For iField As Integer = 0 To GConfigExt.DialogFields.Count - 1
+            For iField As Integer = 0 To PropFields.Count - 1
                 g_Logging.WriteLog("CONF", 0, 0, "FormField " & iField & PropFields(iField).ToString)
             Next
         Else
@@ -568,7 +568,7 @@ Friend Module SE_AskProperties
             Return MList
         Catch ex As Exception
             g_Logging.WriteLog("AskP", 4, "Error reading favorite materials: " & ex.Message)
-            Return Nothing
+            Return MList
         End Try
     End Function
 

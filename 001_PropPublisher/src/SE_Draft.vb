@@ -97,6 +97,7 @@ Module SE_Draft
                 ActSection = ActSheet.Section
                 ' The count covers the sheets of the active sheet's section only.
                 SEProperties.SetDocCustomProperty(oDoc, _SheetCountPropertyName, ActSection.Sheets.Count)
+                ReleaseCOM(ActSection)
             End If
 
             If _ViewScaleEnabled Then
@@ -140,8 +141,8 @@ Module SE_Draft
 
                 g_Logging.WriteLog("DFT ", 4, "Act. sheet: " & ActSheet.Name & "-> Scale: " & MVSText)
                 g_Logging.WriteLog("DFT ", 4, "Scale List: " & MVSList)
-                ReleaseCOM(ActSheet)
             End If
+            ReleaseCOM(ActSheet)
         End If
         g_Logging.UnindentLog()
     End Sub
@@ -179,6 +180,8 @@ Module SE_Draft
                         MVFound = True
                         ViewScale = d
                     End If
+                    ReleaseCOM(dv)
+                    dv = Nothing
                 Next
             Catch ex As Exception
 

@@ -476,10 +476,10 @@ Module SE_Physikalisch
                 Else
                     ' wenn nicht reicht die daten aus?
                     dDensity = dDensityTmp / 1000
-                    ' Recompute only when allowed and the converted density is above 1 kg/dm³. For
-                    ' example, 7850 / 1000 = 7.85 qualifies, while a density of 0 or 1.0 leaves
-                    ' mass, volume and surface at zero.
-                    If ((bDoUpdate Or bIsUpdated = 2) And (dDensity > 1)) Then
+                    ' Recompute only when allowed and a density is set. For example, 7850 / 1000
+                    ' = 7.85 and 0.9 qualify, while a density of 0 leaves mass, volume and
+                    ' surface at zero.
+                    If ((bDoUpdate Or bIsUpdated = 2) And (dDensity > 0)) Then
                         dCalcAccuracy = dAccuracyTmp
                         ' GetPhysicalProperties overwrote these ByRef inputs, so the document
                         ' density and accuracy are loaded again before computing.

@@ -46,7 +46,8 @@ Module SE_PropMapping
 
         Length = TempConfig.PropertyMappings.Count
 
-        If Length > 0 Then ReDim aMappings(Length - 1)
+        ' Without rules the list is empty, not missing.
+        ReDim aMappings(Length - 1)
 
         For j = 0 To Length - 1
             ok = True
@@ -94,7 +95,7 @@ Module SE_PropMapping
 
 
             ' A rule rejected here still keeps its slot in aMappings. Only the mapping and
-            ' dialog-index setup are skipped.
+            ' dialog-index setup are skipped, and CalculateMapping skips a rule without destination.
             If ok Then
                 With aMappings(j)
 
@@ -298,13 +299,14 @@ Module SE_PropMapping
         g_Logging.IndentLog()
         g_Logging.LoggingModule = "MAP "
 
-        ' Returns Nothing when the index is out of range, the key is missing or does not match, or
-        ' the template cannot be resolved.
+        ' Returns Nothing when the index is out of range, the rule was rejected in GetConfiguration
+        ' and has no destination, the key is missing or does not match, or the template cannot be
+        ' resolved.
         CalculateMapping = Nothing
 
         Dim oKey As String
 
-        If Mapindex >= 0 And Mapindex < (aMappings.Length) Then
+        If Mapindex >= 0 And Mapindex < (aMappings.Length) AndAlso aMappings(Mapindex).sDestProp <> "" Then
 
             With aMappings(Mapindex)
 
@@ -381,11 +383,10 @@ Module SE_PropMapping
     ' Replace all <Collection|Property> tags of the mapping with the property values
     Private Function sGetMappedString(ByVal sMapping As String, ByVal oDocument As Object) As String
         Dim i, nPos, nCount As Integer
-        ' Indexes 0 to 10 allow at most 11 tags per template. A twelfth tag overflows these
-        ' arrays.
-        Dim sTagNames(10) As String
-        Dim sColls(10) As String, sProps(10) As String
-        Dim nSplitMode(10) As Integer
+        ' A tag takes at least two characters, so the template's length bounds the tag count.
+        Dim sTagNames(Len(sMapping)) As String
+        Dim sColls(Len(sMapping)) As String, sProps(Len(sMapping)) As String
+        Dim nSplitMode(Len(sMapping)) As Integer
 
         If sMapping <> "" Then
             nPos = 0
@@ -432,8 +433,8 @@ Module SE_PropMapping
             For i = 0 To nCount - 1
                 sValue = PropertiesIntern.GetProperty(oDocument, sColls(i), sProps(i))
                 If sValue IsNot Nothing AndAlso nSplitMode(i) = 1 Then
-                    ' Needs a '-' in the value. Otherwise IndexOf returns -1 and Substring throws.
-                    sValue = sValue.Substring(0, sValue.IndexOf("-"c)).Trim
+                    ' Without a '-', the whole trimmed value is used.
+                    sValue = sValue.Split("-"c)(0).Trim
                 End If
                 If sValue IsNot Nothing AndAlso nSplitMode(i) = 2 Then
                     ' Without a '-', IndexOf + 1 is 0, so the whole trimmed value is used.

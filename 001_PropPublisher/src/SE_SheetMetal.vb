@@ -218,11 +218,12 @@ Module SE_SheetMetal
             If FlatExists Then
                 g_Logging.WriteLog("PSM ", LogManager.LogLevelConstants.Detailed, "Begin SheetMetal properties: " & oDoc.Name)
 
-                ' The flat is read only if bends, cut length or max bend length is wanted. If none
-                ' is enabled, FlatExists stays True and the flat sizes stay 0.
+                ' The flat is read only if bends, cut length, max bend length or the flat size is
+                ' wanted. If none is enabled, FlatExists stays True and the flat sizes stay 0.
                 If _BendsPublish.VariableEnabled Or _BendsPublish.PropertyEnabled Or
                     _CutLengthPublish.VariableEnabled Or _CutLengthPublish.PropertyEnabled Or
-                    _MaxBendLengthPublish.VariableEnabled Or _MaxBendLengthPublish.PropertyEnabled Then
+                    _MaxBendLengthPublish.VariableEnabled Or _MaxBendLengthPublish.PropertyEnabled Or
+                    mbSplitFlatPropEnabled Then
                     ' FlatExists now means the read succeeded. A False here also stops cut length
                     ' and flat size from being published.
                     FlatExists = GetSheetMetalPropsFromFlat(oDoc, dFlatXDim, dFlatYDim, BendCount, CutLength, dMaxBendLength)
@@ -438,6 +439,8 @@ Module SE_SheetMetal
                         oVar = TryCast(CType(oDoc.Variables, SolidEdgeFramework_VALRETIA.Variables).Translate(_CutVelocityPublish.VariableRealName), SolidEdgeFramework_VALRETIA.variable)
                         g_Logging.WriteLog(LogManager.LogLevelConstants.Detailed, "Cut Velocity: " & oVar.Value.ToString)
                         SplitValueProperties.SetSplitUnitProperties(_CutVelocityPublish, oVar.Value, oDoc, oUOM, g_UseSolidEdgeUnits, 0)
+                        ReleaseCOM(oVar)
+                        oVar = Nothing
                     Catch ex As Exception
                         'Splitvalues formula conversion error.
                         SplitValueProperties.RemoveSplitProperties(_CutVelocityPublish, oDoc)
@@ -598,27 +601,27 @@ Module SE_SheetMetal
         Dim FoldEdges As List(Of SolidEdgeGeometry_VALRETIA.Edge) = Nothing
         Dim OutlineEdges As List(Of SolidEdgeGeometry_VALRETIA.Edge) = Nothing
         Dim NlsId As Integer
+        Dim FlatMeasured As Boolean = False
 
         MaxBendLength = 0
         CutLength = 0
 
         ' Any exception in this block is swallowed. Values set before the failure are kept, and
-        ' the method still returns True.
+        ' the method returns False, as it does when the flat has no faces or outline.
         Try
             oModel.Update()
-            ' CutX and CutY are filled here, so the early False returns below still leave them
-            ' set.
+            ' CutX and CutY are filled here, so the early exits below still leave them set.
             oModel.GetCutSize(CutX, CutY)
             BodyFlat = TryCast(oModel.Body, SolidEdgeGeometry_VALRETIA.Body)
 
             PlanarFaces_Z = GetPlanarFacesWithZNormal(BodyFlat)
             If PlanarFaces_Z.Count = 0 Then
-                Return False
+                Exit Try
             End If
 
             GetFoldAndOutlineEdges(PlanarFaces_Z, FoldEdges, OutlineEdges)
             If OutlineEdges.Count = 0 Then
-                Return False
+                Exit Try
             End If
 
             ' Two fold edges are counted per bend. For example, 10 fold edges give 5 bends: a
@@ -633,6 +636,7 @@ Module SE_SheetMetal
 
             MaxBendLength = GetMaximalLength(FoldEdges)
             CutLength = GetTotalLength(OutlineEdges)
+            FlatMeasured = True
         Catch ex As Exception
         End Try
 
@@ -657,7 +661,7 @@ Module SE_SheetMetal
             Next
         End If
 
-        Return True
+        Return FlatMeasured
     End Function
 End Module
 'Namespace PropPublisher

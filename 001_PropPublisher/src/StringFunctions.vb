@@ -24,15 +24,15 @@ Module StringFunctions
 
         ' nStart is 0-based. On a match the text between the markers is returned without them, and
         ' nStart moves one past the closing marker so repeated calls walk the string. Example:
-        ' "a'P1'b" from 0 with "'" gives "P1" and nStart 5. With no opening marker the result is
-        ' "" and nStart is -1.
+        ' "a'P1'b" from 0 with "'" gives "P1" and nStart 5. Without a closing marker the rest of
+        ' the string is returned. With no opening marker the result is "" and nStart is -1.
         nPos1 = sSource.IndexOf(sMarkerChar1, nStart)
         If nPos1 = -1 Then
             nPos2 = -1
             nStart = -1
         Else
             nPos2 = sSource.IndexOf(sMarkerChar, nPos1 + 1)
-            If nPos2 = 0 Then
+            If nPos2 = -1 Then
                 nPos2 = Len(sSource)
             End If
             nStart = nPos2 + 1
@@ -45,9 +45,10 @@ Module StringFunctions
 sGetNamedSubString_Exit:
         sGetNamedSubString = sNamedSubString
         Exit Function
-' Any exception returns "".
+' Any exception returns "" and ends the scan: nStart is -1.
 sGetNamedSubString_Err:
         sNamedSubString = ""
+        nStart = -1
         GoTo sGetNamedSubString_Exit
     End Function
     Public Function sReplaceNamedSubString(ByVal sSource As String, ByVal sReplName As String, ByVal sNewString As String, ByVal sMarkerChar1 As String, Optional ByVal sMarkerChar2 As String = "") As String
@@ -85,9 +86,9 @@ sGetNamedSubString_Err:
             sNamedSubString = sWork.Substring(nPos1 + 1, nPos2 - nPos1 - 1)
             If sNamedSubString = sReplName Then
                 sWork = sWork.Substring(0, nPos1) & sNewString & sWork.Substring(nPos2 + 1)
-                ' A replacement shifts all later positions, so the scan restarts at index 1.
+                ' A replacement shifts all later positions, so the scan restarts at index 0.
                 nPos1 = 0
-                nPos2 = 0
+                nPos2 = -1
             End If
             ' The closing marker of a pair that does not match is never reused as the next opening
             ' marker.
