@@ -22,7 +22,7 @@ Class Multibody
                                        ByRef IsDesignModelActive As Boolean) As Boolean
         Dim Models As SolidEdgePart_VALRETIA.Models = Nothing
         Dim Constructions As SolidEdgePart_VALRETIA.Constructions = Nothing
-        Dim FlatPatternModel As SolidEdgePart_VALRETIA.FlatPatternModels = Nothing
+        Dim FlatPatterns As SolidEdgePart_VALRETIA.FlatPatternModels = Nothing
 
         ' The ByRef counts are reset first, so every early return leaves them at zero or at the
         ' partial counts reached so far.
@@ -40,11 +40,11 @@ Class Multibody
             If Doc.Type = SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igPartDocument Or Doc.Type = SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igSyncPartDocument Then
                 Models = CType(Doc, SolidEdgePart_VALRETIA.PartDocument).Models
                 Constructions = CType(Doc, SolidEdgePart_VALRETIA.PartDocument).Constructions
-                FlatPatternModel = CType(Doc, SolidEdgePart_VALRETIA.PartDocument).FlatPatternModels
+                FlatPatterns = CType(Doc, SolidEdgePart_VALRETIA.PartDocument).FlatPatternModels
             ElseIf Doc.Type = SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igSheetMetalDocument Or Doc.Type = SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igSyncSheetMetalDocument Then
                 Models = CType(Doc, SolidEdgePart_VALRETIA.SheetMetalDocument).Models
                 Constructions = CType(Doc, SolidEdgePart_VALRETIA.SheetMetalDocument).Constructions
-                FlatPatternModel = CType(Doc, SolidEdgePart_VALRETIA.SheetMetalDocument).FlatPatternModels
+                FlatPatterns = CType(Doc, SolidEdgePart_VALRETIA.SheetMetalDocument).FlatPatternModels
             Else
                 Return False
             End If
@@ -82,12 +82,12 @@ Class Multibody
 
                 Next
 
-                If FlatPatternModel IsNot Nothing Then
-                    If FlatPatternModel.Count > 0 Then
+                If FlatPatterns IsNot Nothing Then
+                    If FlatPatterns.Count > 0 Then
                         ' With no design model active, every flat pattern counts; with one active,
                         ' only one is reported.
                         If Not IsDesignModelActive Then
-                            FlatPatternModelCount = FlatPatternModel.Count
+                            FlatPatternModelCount = FlatPatterns.Count
                         Else
                             FlatPatternModelCount = 1
                         End If
@@ -142,11 +142,11 @@ Class Multibody
     ''' <param name="Doc">Quelldokument</param>
     ''' <returns>gefundenes Flat Pattern Model</returns>
     ''' <remarks></remarks>
-    Friend Shared Function GetSheetMeltalFlatModel(ByVal Doc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument) As SolidEdgePart_VALRETIA.FlatPatternModel
+    Friend Shared Function GetSheetMetalFlatModel(ByVal Doc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument) As SolidEdgePart_VALRETIA.FlatPatternModel
         Dim ThisFlatPattern As SolidEdgePart_VALRETIA.FlatPatternModel = Nothing
         Dim FlatPatternModels As SolidEdgePart_VALRETIA.FlatPatternModels = Nothing
         Dim SheetModels As SolidEdgePart_VALRETIA.Models = Nothing
-        Dim FlatPatternModelCount As Integer
+        Dim MaxFeatureCount As Integer
 
         If Doc.Type = SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igPartDocument Or Doc.Type = SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igSyncPartDocument Then
             SheetModels = CType(Doc, SolidEdgePart_VALRETIA.PartDocument).Models
@@ -158,21 +158,21 @@ Class Multibody
             Return Nothing
         End If
 
-        FlatPatternModelCount = 0
-        Dim ModelCount As Integer = 0
+        MaxFeatureCount = 0
+        Dim BestIndex As Integer = 0
 
         If SheetModels IsNot Nothing AndAlso SheetModels.Count > 0 And FlatPatternModels IsNot Nothing AndAlso FlatPatternModels.Count > 0 Then
 
             ' Find the best Flat model
-            For ThisModel As Integer = 1 To FlatPatternModels.Count
+            For PatternIndex As Integer = 1 To FlatPatternModels.Count
                 Try
                     ' Item is 1-based. The pattern with the most features wins, and on a tie the
                     ' earlier index stays. If every pattern has zero features, none is chosen and
                     ' Nothing is returned.
-                    If FlatPatternModels.Item(ThisModel).Features.Count > FlatPatternModelCount Then
-                        ThisFlatPattern = FlatPatternModels.Item(ThisModel)
-                        FlatPatternModelCount = ThisFlatPattern.Features.Count
-                        ModelCount = ThisModel
+                    If FlatPatternModels.Item(PatternIndex).Features.Count > MaxFeatureCount Then
+                        ThisFlatPattern = FlatPatternModels.Item(PatternIndex)
+                        MaxFeatureCount = ThisFlatPattern.Features.Count
+                        BestIndex = PatternIndex
                     End If
 
                 Catch ex As Exception
@@ -180,12 +180,12 @@ Class Multibody
                 End Try
             Next
 
-            If ModelCount > 0 Then
-                If SheetModels.Count >= ModelCount Then
-                    ThisFlatPattern = FlatPatternModels.Item(ModelCount)
+            If BestIndex > 0 Then
+                If SheetModels.Count >= BestIndex Then
+                    ThisFlatPattern = FlatPatternModels.Item(BestIndex)
                     ' The body name is read from the model at the same index as the chosen flat
                     ' pattern.
-                    g_Logging.WriteLog(4, "Found Flat model from  : " & SheetModels.Item(ModelCount).BodyName)
+                    g_Logging.WriteLog(4, "Found Flat model from  : " & SheetModels.Item(BestIndex).BodyName)
                 Else
                     g_Logging.WriteLog(4, "No Flat model found")
                 End If

@@ -315,7 +315,7 @@ Module SE_Physikalisch
         End If
         ' bDoUpdate is True on every path that reaches this call. Whether a recompute happens
         ' therefore depends only on density and model status.
-        If Not GetModelPhysicalProps1(oDoc, dMass, dVolume, dSurface, dTmpAcc, dTmpDensity, bDoUpdate) Then
+        If Not GetModelPhysicalProps(oDoc, dMass, dVolume, dSurface, dTmpAcc, dTmpDensity, bDoUpdate) Then
             g_Logging.WriteLog("PHYS", 1, "phys.props. calculation fail in " & oDoc.FullName.ToString)
         Else
             bRetValue = True
@@ -389,7 +389,7 @@ Module SE_Physikalisch
     ''' <summary>
     ''' dAccuracy is set only when a design model was evaluated.
     ''' </summary>
-    Private Function GetModelPhysicalProps1(oDocument As SolidEdgeFramework_VALRETIA.SolidEdgeDocument,
+    Private Function GetModelPhysicalProps(oDocument As SolidEdgeFramework_VALRETIA.SolidEdgeDocument,
                                                       ByRef dMass As Double,
                                                       ByRef dVolume As Double,
                                                       ByRef dSurface As Double,
@@ -427,8 +427,8 @@ Module SE_Physikalisch
             PhysState = PartPhysicalStatus(oDocument)
             ' Status 0 falls through to the model calculation. Status 2 takes the values from
             ' GetUserPhysicalProperties instead.
-            If (PhysState = 0) Then
-            ElseIf (PhysState = 2) Then
+            If (PhysState = PhysicalPropertiesStatusConstants.seComputed) Then
+            ElseIf (PhysState = PhysicalPropertiesStatusConstants.seUserDefined) Then
                 Call GetUserPhysicalProp(oDocument, dMass, dVolume, dSurface)
                 ' User values come without a density, so it is derived as mass / volume / 1000 in
                 ' kg/dm³. For example, 7.85 / 0.001 / 1000 = 7.85. A zero volume gives Infinity or
@@ -439,22 +439,22 @@ Module SE_Physikalisch
             End If
 
             Dim bIsMultiBody As Boolean
-            Dim MinVnum As Integer
-            Dim MaxVnum As Integer
-            Dim m_SelVRange As Integer
-            Dim lMultiBodyCount As Integer
-            Dim bVisibleBodies As Boolean
+            Dim SheetMetalModelCount As Integer
+            Dim PartModelCount As Integer
+            Dim FlatPatternModelCount As Integer
+            Dim ConstrModelCount As Integer
+            Dim IsDesignModelActive As Boolean
 
             dTmpDensity = PartDensity(oDocument, dAccuracyTmp)
             dDensity = dTmpDensity
 
             ' Ab welcher Elementanzahl ist es Multibody?
             ' Sind überhaupt bodies vorhanden?
-            bIsMultiBody = Multibody.IsMultiBody(oDocument, MaxVnum, MinVnum, lMultiBodyCount, m_SelVRange, bVisibleBodies)
+            bIsMultiBody = Multibody.IsMultiBody(oDocument, PartModelCount, SheetMetalModelCount, ConstrModelCount, FlatPatternModelCount, IsDesignModelActive)
 
-            ' Without any body range, no model is queried and the result stays False with zero
-            ' values.
-            If (MaxVnum > 0) Or (MinVnum > 0) Then
+            ' Without any part or sheet-metal model, no model is queried and the result stays False
+            ' with zero values.
+            If (PartModelCount > 0) Or (SheetMetalModelCount > 0) Then
                 Dim oModels As SolidEdgePart_VALRETIA.Models
 
                 oModels = Multibody.GetDesignModels(oDocument)

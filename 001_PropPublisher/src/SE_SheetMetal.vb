@@ -499,7 +499,7 @@ Module SE_SheetMetal
         If oDoc Is Nothing Then
             Return False
         End If
-        flatModel = Multibody.GetSheetMeltalFlatModel(oDoc)
+        flatModel = Multibody.GetSheetMetalFlatModel(oDoc)
 
         If flatModel Is Nothing Then
             Return False
