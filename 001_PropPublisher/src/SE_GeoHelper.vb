@@ -64,7 +64,7 @@ Friend Module SE_GeoHelper
         Dim curFaceID As Integer
         Dim curFace As SolidEdgeGeometry_VALRETIA.Face
         Dim i As Integer
-        Dim sName() As Object
+        Dim EdgeFaces() As Object
         Dim lFaceID As Integer
         Dim lFaceCount As Integer
         Dim bSkip As Boolean
@@ -83,14 +83,14 @@ Friend Module SE_GeoHelper
                 theEdge = TryCast(theEdges.Item(i), SolidEdgeGeometry_VALRETIA.Edge)
                 lFaceCount = 0
                 theEdge.GetFaces(lFaceCount, ArrayFaces)
-                sName = CType(ArrayFaces, Object())
+                EdgeFaces = CType(ArrayFaces, Object())
                 ' GetFaces lists the faces on both sides in no fixed order. Whichever one is not
                 ' the current face is the neighbour. An edge with only one face gets neighbour ID
                 ' 0.
-                lFaceID = TryCast(sName(0), SolidEdgeGeometry_VALRETIA.Face).ID
+                lFaceID = TryCast(EdgeFaces(0), SolidEdgeGeometry_VALRETIA.Face).ID
                 If lFaceID = curFaceID Then
                     If lFaceCount > 1 Then
-                        lFaceID = TryCast(sName(1), SolidEdgeGeometry_VALRETIA.Face).ID
+                        lFaceID = TryCast(EdgeFaces(1), SolidEdgeGeometry_VALRETIA.Face).ID
                     Else
                         lFaceID = 0
                     End If
@@ -114,12 +114,12 @@ Friend Module SE_GeoHelper
                 Else
                     OutlineEdges.Add(theEdge)
                 End If
-                ToolBase.ReleaseCOM(sName(0))
-                ToolBase.ReleaseCOM(sName(1))
-                ' sName is the same array as ArrayFaces. Clearing it stops a face of this edge
+                ToolBase.ReleaseCOM(EdgeFaces(0))
+                ToolBase.ReleaseCOM(EdgeFaces(1))
+                ' EdgeFaces is the same array as ArrayFaces. Clearing it stops a face of this edge
                 ' from lingering in the slot for the next edge's GetFaces call.
-                sName(0) = Nothing
-                sName(1) = Nothing
+                EdgeFaces(0) = Nothing
+                EdgeFaces(1) = Nothing
             Next
             ToolBase.ReleaseCOM(theEdges)
         Next
@@ -141,11 +141,10 @@ Friend Module SE_GeoHelper
         Dim StartPoint(2) As Double
         Dim EndPoint(2) As Double
         Dim theEdge As SolidEdgeGeometry_VALRETIA.Edge
-        Dim maxDeltaX As Double
-        Dim maxDeltaY As Double
+        Dim DeltaX As Double
+        Dim DeltaY As Double
         Dim LengthSquare As Double
         Dim MaximumSqare As Double
-        Dim ReturnValue As Double
 
         MaximumSqare = 0.0
 
@@ -154,9 +153,9 @@ Friend Module SE_GeoHelper
             StartPoint = CType(StartArray, Double())
             EndPoint = CType(PointArray, Double())
 
-            maxDeltaX = EndPoint(0) - StartPoint(0)
-            maxDeltaY = EndPoint(1) - StartPoint(1)
-            LengthSquare = (maxDeltaX * maxDeltaX) + (maxDeltaY * maxDeltaY)
+            DeltaX = EndPoint(0) - StartPoint(0)
+            DeltaY = EndPoint(1) - StartPoint(1)
+            LengthSquare = (DeltaX * DeltaX) + (DeltaY * DeltaY)
             ' The threshold is on the squared length: 1e-6 squared equals 1 mm. Edges whose end
             ' points coincide, such as full circles, are ignored. Only X and Y are used. An empty
             ' list returns 0. Example: (0,0) to (0.3,0.4) gives 0.25, returning 0.5.
@@ -167,26 +166,20 @@ Friend Module SE_GeoHelper
             End If
         Next
 
-        ReturnValue = Math.Sqrt(MaximumSqare)
-        Return ReturnValue
+        Return Math.Sqrt(MaximumSqare)
     End Function
 
     Public Function GetTotalLength(ByVal OutlineEdges As List(Of SolidEdgeGeometry_VALRETIA.Edge)) As Double
         Dim theEdge As SolidEdgeGeometry_VALRETIA.Edge
         Dim TotalLength As Double
-        Dim EdgeLengthValue As Double
-        Dim ReturnValue As Double
 
         TotalLength = 0.0
         For Each theEdge In OutlineEdges
             ' stattdessen durch meine Edge-Length ersetzen wg Bogen
-            EdgeLengthValue = EdgeLength(theEdge)
-            TotalLength += EdgeLengthValue
+            TotalLength += EdgeLength(theEdge)
         Next
 
-        ReturnValue = TotalLength
-
-        Return ReturnValue
+        Return TotalLength
     End Function
 
     Public Function EdgeType(ByVal theEdge As SolidEdgeGeometry_VALRETIA.Edge) As SolidEdgeGeometry_VALRETIA.GNTTypePropertyConstants
@@ -232,12 +225,12 @@ Friend Module SE_GeoHelper
     End Function
 
     Public Function EdgeCircleLength(ByVal theEdge As SolidEdgeGeometry_VALRETIA.Edge) As Double
-        Dim temp(2) As Double
-        Dim tempDir1(2) As Double
-        Dim tempDir2(2) As Double
-        Dim ArcExt(2) As Double
-        Dim rRadius As Double
-        Dim NormalVector(2) As Double
+        Dim ArcCenter(2) As Double
+        Dim ArcStart(2) As Double
+        Dim ArcEnd(2) As Double
+        Dim ArcNormal(2) As Double
+        Dim StartAngle As Double
+        Dim MajorAxis(2) As Double
         Dim ArcAngle As Double
         Dim CircleRadius As Double
         Dim rLength As Double = 0.0
@@ -255,12 +248,12 @@ Friend Module SE_GeoHelper
         Else
 
             Try
-                Dim rFaceNormal As Boolean = True
+                Dim UseFaceNormal As Boolean = True
                 ' The argument order maps ArcAngle to SweepAngle and CircleRadius to Radius. The
                 ' other outputs are not used here. UseFaceNormal makes the sweep direction follow
                 ' the adjacent face rather than the circle's own axis.
-                GetArcData(theEdge, rFaceNormal, temp, ArcExt, tempDir1, tempDir2, _
-                           rRadius, ArcAngle, NormalVector, CircleRadius)
+                GetArcData(theEdge, UseFaceNormal, ArcCenter, ArcNormal, ArcStart, ArcEnd, _
+                           StartAngle, ArcAngle, MajorAxis, CircleRadius)
                 ' The return code is not checked. When GetArcData reports a circle or non-circular
                 ' geometry, or throws, ArcAngle stays 0 and the length is 0.
                 rLength = CircleRadius * ArcAngle
@@ -316,7 +309,7 @@ Friend Module SE_GeoHelper
         Dim tmpCoord() As Double
         Dim tmpStartPoint() As Double
         Dim tmpEndPoint() As Double
-        Dim tmpCode As Double
+        Dim SignedSine As Double
         Dim tmpUnitStartTangent() As Double
         Dim tmpUnitEndTangent() As Double
         Dim tmpCrossProduct() As Double
@@ -368,15 +361,15 @@ Friend Module SE_GeoHelper
         ArcEdge.GetEndPoints(StartPointArray, EndPointArray)
 
         'get the mid point of the arc
-        Dim [ParamArray](1) As Double
+        Dim ParamRange(1) As Double
         Dim ParamValue As Array = Array.CreateInstance(GetType(Double), 1)
         Dim MidPoint As Array = Array.CreateInstance(GetType(Double), 3)
 
         ' The arc's midpoint decides its direction. Two end points alone cannot tell the short arc
         ' from the long one.
-        ArcEdge.GetParamExtents([ParamArray](0), [ParamArray](1))
+        ArcEdge.GetParamExtents(ParamRange(0), ParamRange(1))
 
-        ParamValue(0) = ([ParamArray](0) + [ParamArray](1)) / 2
+        ParamValue(0) = (ParamRange(0) + ParamRange(1)) / 2
 
         ArcEdge.GetPointAtParam(1, ParamValue, MidPoint)
 
@@ -431,23 +424,23 @@ Friend Module SE_GeoHelper
         Normalize(tmpUnitEndTangent)
 
         VectorCrossProduct(tmpUnitStartTangent, tmpUnitEndTangent, tmpCrossProduct)
-        tmpCode = VectorLength(tmpCrossProduct)
+        SignedSine = VectorLength(tmpCrossProduct)
 
         If VectorDotProduct(rNormalVector, tmpCrossProduct) < 0 Then
-            tmpCode = -tmpCode
+            SignedSine = -SignedSine
         End If
 
-        ' tmpCode is the signed sine of the turn from start to end about the normal. A
+        ' SignedSine is the sine of the turn from start to end about the normal. A
         ' non-negative cosine means a turn within 90 degrees either way. A positive turn gets 2π
         ' added here and removed again below. Example: start (r,0,0), end (0,r,0), normal +Z gives
         ' sine 1 and cosine 0, so 2π + π/2, reduced to π/2. An end at (0,-r,0) gives 2π - π/2 =
         ' 3π/2.
         If VectorDotProduct(tmpUnitStartTangent, tmpUnitEndTangent) >= 0 Then
-            SweepAngle = 2 * Math.PI + Math.Asin(tmpCode)
+            SweepAngle = 2 * Math.PI + Math.Asin(SignedSine)
         Else
             ' A negative cosine means a turn between 90 and 270 degrees. π minus the arcsine
             ' covers that span; for example, sine 0 gives π.
-            SweepAngle = Math.PI - Math.Asin(tmpCode)
+            SweepAngle = Math.PI - Math.Asin(SignedSine)
         End If
 
         ' Brings the result into the range (0, 2π]. Coinciding start and end directions keep
@@ -512,7 +505,6 @@ Friend Module SE_GeoHelper
         Dim EndParamsArray As Array = Array.CreateInstance(GetType(Double), 2)
         Dim AtParams(1) As Double
         Dim AtParamsArray As Array = Array.CreateInstance(GetType(Double), 3)
-        Dim NormalVector() As Double
 
         theFace.GetParamRange(StartParamsArray, EndParamsArray)
 
@@ -521,32 +513,24 @@ Friend Module SE_GeoHelper
         AtParams(1) = (StartParamsArray.GetValue(1) + EndParamsArray.GetValue(1)) / 2
 
         theFace.GetNormal(1, AtParams, AtParamsArray)
-        NormalVector = CType(AtParamsArray, Double())
 
-        Return NormalVector
+        Return CType(AtParamsArray, Double())
     End Function
 
     Private Function VectorLength(ByRef InVector() As Double) As Double
         Dim x1 As Double
         Dim x2 As Double
         Dim x3 As Double
-        Dim ReturnValue As Double
 
         x1 = InVector(0)
         x2 = InVector(1)
         x3 = InVector(2)
 
-        ReturnValue = Math.Sqrt(x1 * x1 + x2 * x2 + x3 * x3)
-
-        VectorLength = ReturnValue
+        VectorLength = Math.Sqrt(x1 * x1 + x2 * x2 + x3 * x3)
     End Function
 
     Private Function VectorDotProduct(ByRef Vector1() As Double, ByRef Vector2() As Double) As Double
-        Dim ReturnValue As Double
-
-        ReturnValue = Vector1(0) * Vector2(0) + Vector1(1) * Vector2(1) + Vector1(2) * Vector2(2)
-
-        Return ReturnValue
+        Return Vector1(0) * Vector2(0) + Vector1(1) * Vector2(1) + Vector1(2) * Vector2(2)
     End Function
 
     ''' <summary>
@@ -609,12 +593,10 @@ Friend Module SE_GeoHelper
 
     Private Function DistPointPoint2D(ByRef Point1() As Double, ByRef Point2() As Double) As Double
         Dim x, y As Double
-        Dim ReturnValue As Double
 
         x = Point1(0) - Point2(0)
         y = Point1(1) - Point2(1)
-        ReturnValue = Math.Sqrt(x * x + y * y)
-        Return ReturnValue
+        Return Math.Sqrt(x * x + y * y)
     End Function
 
 End Module
