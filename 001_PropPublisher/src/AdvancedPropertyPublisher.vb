@@ -67,7 +67,7 @@ Public Class VALRETIATool
 
         Dim FoundError As Boolean
         Dim KonfigFile As String = ""
-        Dim StepKey As Integer
+        Dim nRC As Integer
 
 
         FoundError = False
@@ -117,7 +117,7 @@ Public Class VALRETIATool
         If GlobalPath <> "" Then
             _ToolOptions = New MyProgramOptions(GlobalPath)
             If Not _ToolOptions.HasGlobalPrefs Then
-                MsgBox(_Nls.GetNLString("Messages.ErrorPreferenceFile", StepKey, _ToolOptions.GlobalPrefsError), _
+                MsgBox(_Nls.GetNLString("Messages.ErrorPreferenceFile", nRC, _ToolOptions.GlobalPrefsError), _
                       vbExclamation, "AdvProp")
             End If
         Else

@@ -142,7 +142,7 @@ Class Multibody
     ''' <param name="Doc">Quelldokument</param>
     ''' <returns>gefundenes Flat Pattern Model</returns>
     ''' <remarks></remarks>
-    Friend Shared Function GetSheetMetalFlatModel(ByVal Doc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument) As SolidEdgePart_VALRETIA.FlatPatternModel
+    Friend Shared Function GetSheetMeltalFlatModel(ByVal Doc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument) As SolidEdgePart_VALRETIA.FlatPatternModel
         Dim ThisFlatPattern As SolidEdgePart_VALRETIA.FlatPatternModel = Nothing
         Dim FlatPatternModels As SolidEdgePart_VALRETIA.FlatPatternModels = Nothing
         Dim SheetModels As SolidEdgePart_VALRETIA.Models = Nothing

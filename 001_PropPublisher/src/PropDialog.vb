@@ -341,8 +341,8 @@ Friend Class PropDialog
     Private Sub UpdateFormValues()
         Dim currProp As SE_AskProperties.PropertyField, currVal As String
         Dim ctrlFromTable As Control
-        Dim materialFound As Boolean
-        Dim otherFound As Boolean
+        Dim IsChanged As Boolean
+        Dim IsMapTarget As Boolean
 
         For numField As Integer = 0 To SE_AskProperties.PropFields.Count - 1
             currProp = SE_AskProperties.PropFields(numField)
@@ -350,10 +350,9 @@ Friend Class PropDialog
 
             If currProp.IsMaterial Then
             Else
-                currVal = SE_PropMapping.PropertiesIntern.GetProperty(Nothing, currProp.PropCol, currProp.PropName, materialFound, otherFound)
-                ' The control is overwritten only when GetProperty returns a value and sets
-                ' materialFound.
-                If Not currVal Is Nothing And materialFound Then ctrlFromTable.Text = currVal
+                currVal = SE_PropMapping.PropertiesIntern.GetProperty(Nothing, currProp.PropCol, currProp.PropName, IsChanged, IsMapTarget)
+                ' The control is overwritten only when GetProperty returns a value and sets IsChanged.
+                If Not currVal Is Nothing And IsChanged Then ctrlFromTable.Text = currVal
             End If
             currProp = Nothing
         Next

@@ -197,33 +197,32 @@ Friend Module SE_AskProperties
 
             g_Logging.WriteLog("AskP", 4, "Do Custom action: " & DialogData.sCustomer)
 
-            Dim temp As String
-            Dim templength As Integer
-            Dim templenght1 As Integer
-            Dim templenghtpos As Integer
-            Dim IsEmptyVar As Boolean
-            Dim SingleEntry As Boolean
+            Dim PlmNumber As String
+            Dim FirstDot As Integer
+            Dim SecondDot As Integer
+            Dim IsMapTarget As Boolean
+            Dim IsChanged As Boolean
             Try
-                temp = PropertiesIntern.GetProperty(Nothing, PropFields(PLMIndex).PropCol, PropFields(PLMIndex).PropName, SingleEntry, IsEmptyVar) 'PLMDokumentnummer
-                templength = InStr(1, temp, ".")
-                templenght1 = InStr(templength + 1, temp, ".")
+                PlmNumber = PropertiesIntern.GetProperty(Nothing, PropFields(PLMIndex).PropCol, PropFields(PLMIndex).PropName, IsChanged, IsMapTarget) 'PLMDokumentnummer
+                FirstDot = InStr(1, PlmNumber, ".")
+                SecondDot = InStr(FirstDot + 1, PlmNumber, ".")
 
                 ' The rule needs at least two dots in PLMDokumentnummer. With fewer dots, or with
                 ' a prefix other than "15" or "16", Positionsnummer keeps its value.
-                If templength > 0 And templenght1 > 0 Then
-                    If temp.Substring(0, templength - 1) = "15" Then
+                If FirstDot > 0 And SecondDot > 0 Then
+                    If PlmNumber.Substring(0, FirstDot - 1) = "15" Then
                         ' The field is cleared before the new value is set. If CInt throws on a
                         ' non-numeric middle part, the exception is caught after this clear, so
                         ' Positionsnummer stays empty.
                         PropertiesIntern.SetPropertyValue(PropFields(position).PropCol, PropFields(position).PropName, "") 'Positionsnummer
                         ' Example: "15.007.3" has its first dot at 3 and its second at 7 (InStr
                         ' counts from 1), so Substring(3, 3) gives "007", which is stored as "7".
-                        PropertiesIntern.SetPropertyValue(PropFields(position).PropCol, PropFields(position).PropName, CInt(temp.Substring(templength, templenght1 - templength - 1)).ToString) 'Positionsnummer
-                    ElseIf temp.Substring(0, templength - 1) = "16" Then
+                        PropertiesIntern.SetPropertyValue(PropFields(position).PropCol, PropFields(position).PropName, CInt(PlmNumber.Substring(FirstDot, SecondDot - FirstDot - 1)).ToString) 'Positionsnummer
+                    ElseIf PlmNumber.Substring(0, FirstDot - 1) = "16" Then
                         PropertiesIntern.SetPropertyValue(PropFields(position).PropCol, PropFields(position).PropName, "") 'Positionsnummer
                         ' For prefix "16", everything before the second dot is kept, e.g.
                         ' "16.007.3" gives "16.007".
-                        PropertiesIntern.SetPropertyValue(PropFields(position).PropCol, PropFields(position).PropName, temp.Substring(0, templenght1 - 1)) 'Positionsnummer
+                        PropertiesIntern.SetPropertyValue(PropFields(position).PropCol, PropFields(position).PropName, PlmNumber.Substring(0, SecondDot - 1)) 'Positionsnummer
                     End If
                 End If
             Catch ex As Exception
@@ -297,8 +296,8 @@ Friend Module SE_AskProperties
         For i As Integer = 0 To PropFields.Count - 1
             With PropFields.Item(i)
                 Dim sTempValue As String
-                Dim IsEmptyVar As Boolean
-                Dim SingleEntry As Boolean
+                Dim IsMapTarget As Boolean
+                Dim IsChanged As Boolean
 
                 ' FieldEnabled is reset on every call because the field objects are reused.
                 .FieldEnabled = True
@@ -310,7 +309,7 @@ Friend Module SE_AskProperties
                     sTempValue = PropertiesIntern.GetProperty(oDocument, .PropCol, .PropName)
 
                 Else
-                    sTempValue = PropertiesIntern.GetProperty(oDocument, .PropCol, .PropName, SingleEntry, IsEmptyVar)
+                    sTempValue = PropertiesIntern.GetProperty(oDocument, .PropCol, .PropName, IsChanged, IsMapTarget)
                     ' Values bound to the file name are replaced when they are empty or on the
                     ' first save.
                     If .FilenameConnect And (sTempValue = "" Or IsFirstSave) Then
@@ -439,7 +438,7 @@ Friend Module SE_AskProperties
         Dim oMatTab As SolidEdgeFramework.MatTable = Nothing
         Dim LibraryNames As Object = Nothing
         Dim nbrLibraryNames As Integer
-        Dim NLS As Integer
+        Dim nRC As Integer
 
         Try
             oMatTab = oAppl.GetMaterialTable
@@ -447,7 +446,7 @@ Friend Module SE_AskProperties
             oMatTab.GetMaterialLibraryFileList(LibraryNames, nbrLibraryNames)
             ' Entry 0 is the user list of recent and favorite materials. Library files follow by
             ' name without extension, so list positions match the TablesIndex of GetMaterialNames.
-            MatTables.Add(VALRETIATool.MyNls.GetNLString("PropertyDialog.MatTableUser", NLS))
+            MatTables.Add(VALRETIATool.MyNls.GetNLString("PropertyDialog.MatTableUser", nRC))
 
             For Each SingleTable As Object In DirectCast(LibraryNames, Array)
                 MatTables.Add(System.IO.Path.GetFileNameWithoutExtension(SingleTable.ToString))

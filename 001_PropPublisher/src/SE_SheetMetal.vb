@@ -26,11 +26,11 @@ Module SE_SheetMetal
     Public Sub GetConfiguration(ByVal MyConfig As MyProgramOptions)
         ' Copies the configured variable and property names into the publish settings and logs
         ' them. It is meant to run once, before any document is processed.
-        Dim i As Integer
+        Dim nRC As Integer
 
         _GConfig = MyConfig
         With _GConfig.GlobalConfigModel
-            _LocalToolName = VALRETIATool.MyNls.GetNLString("VALRETIATool.ToolName", i)
+            _LocalToolName = VALRETIATool.MyNls.GetNLString("VALRETIATool.ToolName", nRC)
             ' Prepare Flat Publish Properties
             _ThicknessPublish.VariableName = "MaterialThickness"
             _ThicknessPublish.VariablePublishName = .ThicknessPropertyName
@@ -499,7 +499,7 @@ Module SE_SheetMetal
         If oDoc Is Nothing Then
             Return False
         End If
-        flatModel = Multibody.GetSheetMetalFlatModel(oDoc)
+        flatModel = Multibody.GetSheetMeltalFlatModel(oDoc)
 
         If flatModel Is Nothing Then
             Return False
