@@ -152,7 +152,7 @@ Module SE_Asm
         Dim oMsg As MsgBoxResult
         Dim bErrorDisplayed As Boolean
         Dim bGeoChanged As Boolean
-        Dim bPsmChanged As Boolean
+        Dim bPhysUpToDate As Boolean
         Dim bIsCurrentDoc As Boolean
         Dim bDocChanged As Boolean
 
@@ -186,11 +186,10 @@ Module SE_Asm
         oOccs = oDoc.Occurrences
         If oOccs.Count > 0 Then
             PP = oDoc.PhysicalProperties
-            bPsmChanged = PP.IsUpToDate
+            bPhysUpToDate = PP.IsUpToDate
             ' The dialog or forced recalculation is only considered while the assembly's physical
-            ' properties are out of date. bPsmChanged holds PhysicalProperties.IsUpToDate, so from
-            ' here on True means "up to date".
-            If (_ShowRecalcDialog Or ForceRecalculation) AndAlso Not bPsmChanged Then
+            ' properties are out of date.
+            If (_ShowRecalcDialog Or ForceRecalculation) AndAlso Not bPhysUpToDate Then
                 ' With forced recalculation the user is asked first. DefaultButton2 makes No the
                 ' default answer. PP.Update runs and both flags are set only when the sub-part
                 ' walk reports success.
@@ -203,7 +202,7 @@ Module SE_Asm
                         ' well and every file is processed once even if it occurs several times.
                         If UpdateSubParts(oDoc, ForceRecalculation, False, False) Then
                             PP.Update()
-                            bPsmChanged = True
+                            bPhysUpToDate = True
                             bGeoChanged = True
                         End If
                     End If
@@ -217,16 +216,16 @@ Module SE_Asm
                             ' sub-parts were updated, and Update is called on that object.
                             PP = oDoc.PhysicalProperties
                             PP.Update()
-                            bPsmChanged = True
+                            bPhysUpToDate = True
                             bGeoChanged = True
                         End If
                     End If
                 ElseIf ForceRecalculation Then
                     ' Forced recalculation of a document that is not the current one updates
-                    ' silently, without any dialog. bPsmChanged then reflects whatever IsUpToDate
+                    ' silently, without any dialog. bPhysUpToDate then reflects whatever IsUpToDate
                     ' reports after the update.
                     PP.Update()
-                    bPsmChanged = PP.IsUpToDate
+                    bPhysUpToDate = PP.IsUpToDate
                     bGeoChanged = True
                 End If
             End If
@@ -234,7 +233,7 @@ Module SE_Asm
             ReleaseCOM(PP)
             PP = Nothing
 
-            If bPsmChanged Then
+            If bPhysUpToDate Then
                 g_Logging.WriteLog(1, "Physical Properties are up to date")
                 ' Summing is skipped only when the properties are up to date, the geometry has not
                 ' changed, recalculation is not forced, and the stored surface variable still
@@ -253,7 +252,7 @@ Module SE_Asm
                 ' Out-of-date properties produce zero totals with "not valid" comments.
                 ' bDocChanged stays False, so none of them are written. Because bCheckSum is
                 ' False, the version property is cleared further down.
-                If Not bPsmChanged Then
+                If Not bPhysUpToDate Then
                     g_Logging.WriteLog(1, "Physical Properties not up to date")
                     dMass = 0.0
                     dSurface = 0.0
@@ -305,7 +304,7 @@ Module SE_Asm
 
                                 PP = oDoc.PhysicalProperties
                                 PP.Update()
-                                bPsmChanged = True
+                                bPhysUpToDate = True
                                 bGeoChanged = True
 
                                 'Dispose or cleanup el-PP
@@ -450,7 +449,7 @@ Module SE_Asm
     Private Function GetSums(ByRef oDocument As SEAsm.AssemblyDocument, ByRef bDoPARSurf As Boolean, ByRef bDoPSMSurf As Boolean, ByRef bDoMass As Boolean, ByRef bDoVolume As Boolean, _
         ByRef dMass As Double, ByRef dVolume As Double, ByRef dSurface As Double, _
         ByRef sMassComment As String, ByRef sVolumeComment As String, ByRef sSurfaceComment As String) As Boolean
-        Dim bError As Boolean
+        Dim bSumValid As Boolean
         Dim bPartError As Boolean
         Dim bCheckSum As Boolean
         Dim bPartChanged As Boolean
@@ -475,7 +474,7 @@ Module SE_Asm
         Dim iMsg As Integer
 
         Dim sPartComment As String = ""
-        Dim oType As VariableReturnStatus
+        Dim VarStatus As VariableReturnStatus
 
         oPhysics = Nothing
 
@@ -603,16 +602,16 @@ Module SE_Asm
                                                 ' equals the published-variable text. The old
                                                 ' variable name is accepted with any comment as long
                                                 ' as its value is not negative.
-                                                dAsmSurface = getVariableValue(oTempDoc, _SurfacePublish.VariableRealName, "VALRETIA AdvPropPublisher, published this variable", oType, sSurfaceComment)
-                                                If oType = VariableReturnStatus.NotFound Then
+                                                dAsmSurface = getVariableValue(oTempDoc, _SurfacePublish.VariableRealName, "VALRETIA AdvPropPublisher, published this variable", VarStatus, sSurfaceComment)
+                                                If VarStatus = VariableReturnStatus.NotFound Then
                                                     If _ToolSurfaceVarName = "" Then
                                                         dAsmSurface = 0.0
                                                         bPartError = True
                                                     Else
-                                                        dAsmSurface = getVariableValue(oTempDoc, _ToolSurfaceVarName, "", oType, sSurfaceComment)
+                                                        dAsmSurface = getVariableValue(oTempDoc, _ToolSurfaceVarName, "", VarStatus, sSurfaceComment)
                                                     End If
                                                 End If
-                                                bPartError = (oType <> VariableReturnStatus.ValidValue)
+                                                bPartError = (VarStatus <> VariableReturnStatus.ValidValue)
 
                                                 If bPartError Then
                                                     bPartError = True
@@ -621,11 +620,11 @@ Module SE_Asm
                                                     ' That makes OnlyFirstError show exactly one message
                                                     ' per GetSums call.
                                                     If _DisplayErrors > 0 Or (_DisplayErrors = ToolOptionsValues.AsmSumErrorMode.OnlyFirstError And Not bCheckSum) Then
-                                                        If oType = VariableReturnStatus.NotFound Then
+                                                        If VarStatus = VariableReturnStatus.NotFound Then
                                                             g_Logging.WriteLog(1, "Show User Dialog: no Variable (GetVariableValue)")
                                                             MsgBox(MyNls.GetNLString("Messages.ErrVariable", iMsg, _SurfacePublish.VariableRealName, oDocument.Name) & _
                                                                 IIf(_DisplayErrors <> ToolOptionsValues.AsmSumErrorMode.OnlyFirstError, "", vbNewLine & MyNls.GetNLString("Messages.MsgNoMoreErrors", iMsg)).ToString, MsgBoxStyle.SystemModal, _LocalToolName)
-                                                        ElseIf oType = VariableReturnStatus.InvalidValue Then
+                                                        ElseIf VarStatus = VariableReturnStatus.InvalidValue Then
                                                             g_Logging.WriteLog(1, "Show User Dialog: wrong Value (GetVariableValue)")
                                                             MsgBox(sSurfaceComment & MyNls.GetNLString("Messages.ErrVariableValue", iMsg, _SurfacePublish.VariableRealName, dAsmSurface.ToString, oDocument.Name) & _
                                                                 IIf(_DisplayErrors > 0, "", vbNewLine & MyNls.GetNLString("Messages.MsgNoMoreErrors", iMsg)).ToString, MsgBoxStyle.SystemModal, _LocalToolName)
@@ -699,9 +698,9 @@ Module SE_Asm
 
 
 
-            ' bError is the success flag returned to the caller. It is True only when the walk did
-            ' not stop on an error and no comment was set.
-            bError = Not bCheckSum And sMassComment = "" And sSurfaceComment = "" And sVolumeComment = ""
+            ' bSumValid is True only when the walk did not stop on an error and no comment was
+            ' set.
+            bSumValid = Not bCheckSum And sMassComment = "" And sSurfaceComment = "" And sVolumeComment = ""
 
 
         Catch ex As Exception
@@ -744,7 +743,7 @@ Module SE_Asm
         ReleaseCOM(oTempDoc)
         ReleaseCOM(oTempOcc)
         g_Logging.UnindentLog()
-        Return bError
+        Return bSumValid
     End Function
     ''' <summary>
     ''' Returns True when surface summing is off. Otherwise it needs the published variable with the
@@ -752,20 +751,20 @@ Module SE_Asm
     ''' variable with a non-negative value.
     ''' </summary>
     Private Function IsSumSurfaceSumValid(ByVal oDocument As SEAsm.AssemblyDocument, ByVal DoSurface As Boolean) As Boolean
-        Dim oType As VariableReturnStatus
+        Dim VarStatus As VariableReturnStatus
         Dim sTempComment As String = ""
         Dim dSurface As Double
         If DoSurface Then
-            dSurface = getVariableValue(DirectCast(oDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), _SurfacePublish.VariableRealName, "VALRETIA AdvPropPublisher, published this variable", oType, sTempComment)
-            If oType = VariableReturnStatus.NotFound Then
+            dSurface = getVariableValue(DirectCast(oDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), _SurfacePublish.VariableRealName, "VALRETIA AdvPropPublisher, published this variable", VarStatus, sTempComment)
+            If VarStatus = VariableReturnStatus.NotFound Then
                 If _ToolSurfaceVarName = "" Then
                     Return False
                 Else
-                    dSurface = getVariableValue(DirectCast(oDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), _ToolSurfaceVarName, "", oType, sTempComment)
-                    Return (oType = VariableReturnStatus.ValidValue)
+                    dSurface = getVariableValue(DirectCast(oDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), _ToolSurfaceVarName, "", VarStatus, sTempComment)
+                    Return (VarStatus = VariableReturnStatus.ValidValue)
                 End If
             Else
-                Return (oType = VariableReturnStatus.ValidValue)
+                Return (VarStatus = VariableReturnStatus.ValidValue)
 
             End If
         Else
@@ -1029,7 +1028,7 @@ Module SE_Asm
     Private Function ProcessAsmOccurrence(ByRef oOcc As SEAsm.Occurrence, _
                         ByVal ForceRecalculation As Boolean) As Boolean
         Dim oDoc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument = Nothing
-        Dim bPathTranslated As Boolean
+        Dim bRefreshDoc As Boolean
         Dim bCheck As Boolean = True
         Dim iMsg As Integer
 
@@ -1041,7 +1040,7 @@ Module SE_Asm
                 With oOcc
                     If .IncludeInPhysicalProperties Then
 
-                        bPathTranslated = False
+                        bRefreshDoc = False
 
                         g_Logging.WriteLog(2, "Update Assembly Phys.: " & .Name)
 
@@ -1054,14 +1053,14 @@ Module SE_Asm
                                 ' The flag is set before MakeWritable, so a sub-assembly whose
                                 ' MakeWritable throws is still refreshed in Finally. Up-to-date
                                 ' sub-assemblies are not refreshed.
-                                bPathTranslated = True
+                                bRefreshDoc = True
                                 oOcc.MakeWritable()
                             End If
                         Catch ex As Exception
                             g_Logging.WriteLog(1, oDoc.Name & " kein Schreibzugriff(ERR: " & Err.Number & ")")
                             _ColErrorFiles.Add(oDoc.Name & " " & MyNls.GetNLString("Messages.ErrNoWriteAccess", iMsg), oDoc.Name)
                         Finally
-                            If bPathTranslated Then
+                            If bRefreshDoc Then
                                 bCheck = SetPropertiesAndVariablesDoc(oDoc, True)
                             End If
 
@@ -1080,7 +1079,7 @@ Module SE_Asm
 
 
     Private Function getVariableValue(ByVal oDocument As SolidEdgeFramework_VALRETIA.SolidEdgeDocument, ByVal sVarName As String, ByVal sValidComment As String, _
-                        ByRef VarError As VariableReturnStatus, ByRef sSourceComment As String) As Double
+                        ByRef VarStatus As VariableReturnStatus, ByRef sSourceComment As String) As Double
         Dim iMsg As Integer
         Dim oVariables As SolidEdgeFramework_VALRETIA.Variables = Nothing
         Dim oRefVariable As Object = Nothing
@@ -1091,7 +1090,7 @@ Module SE_Asm
         g_Logging.LoggingModule = "ASM "
         ' NotFound is the default and remains the result when the variable does not exist or an
         ' exception is swallowed. The returned value is then 0.
-        VarError = VariableReturnStatus.NotFound
+        VarStatus = VariableReturnStatus.NotFound
         Try
             If SEVariables.bTestVariableExists(oDocument, sVarName) Then
 
@@ -1114,23 +1113,23 @@ Module SE_Asm
                     ' to be shown in front of the error text.
                     If getVariableValue < 0 Then
                         sSourceComment = oVariable.GetComment
-                        VarError = VariableReturnStatus.InvalidValue
+                        VarStatus = VariableReturnStatus.InvalidValue
                         _ColErrorFiles.Add(sSourceComment & MyNls.GetNLString("Messages.ErrVariableValue", iMsg, sVarName, getVariableValue.ToString, oDocument.Name), oDocument.Name)
                     Else
                         ' An empty sValidComment accepts any comment. Otherwise the comment must
                         ' match exactly, and a mismatch is InvalidValue with sSourceComment left
                         ' empty.
                         If sValidComment = "" Then
-                            VarError = VariableReturnStatus.ValidValue
+                            VarStatus = VariableReturnStatus.ValidValue
                         Else
                             sComment = oVariable.GetComment
                             If (sComment = sValidComment) Then
-                                VarError = VariableReturnStatus.ValidValue
+                                VarStatus = VariableReturnStatus.ValidValue
                             Else
-                                VarError = VariableReturnStatus.InvalidValue
+                                VarStatus = VariableReturnStatus.InvalidValue
                             End If
                         End If
-                        g_Logging.WriteLog(2, "Get Assembly Variable (" & oDocument.Name & "), " & sVarName & ": " & getVariableValue & " / " & VarError.ToString)
+                        g_Logging.WriteLog(2, "Get Assembly Variable (" & oDocument.Name & "), " & sVarName & ": " & getVariableValue & " / " & VarStatus.ToString)
                     End If
                 End If
             End If
