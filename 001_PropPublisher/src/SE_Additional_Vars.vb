@@ -37,13 +37,13 @@ Module SE_Additional_Vars
         GConfig = MyConfig
 
         Dim UserVarElem As VarSplitElement
-        Dim GlobalMainConfig As ToolGlobalPropertiesExtended = GConfig.GlobalConfigExtended
+        Dim ExtConfig As ToolGlobalPropertiesExtended = GConfig.GlobalConfigExtended
 
         If GConfig.GlobalConfigMain.EnableVariables Then
             g_Logging.WriteLog("CONF", 0, 0, "::Variable Publishing:: ON")
-            g_Logging.WriteLog("CONF", 0, 0, "Publish " & GlobalMainConfig.UserVariableSplit.Count & " variables")
+            g_Logging.WriteLog("CONF", 0, 0, "Publish " & ExtConfig.UserVariableSplit.Count & " variables")
 
-            For Each UserVarElem In GlobalMainConfig.UserVariableSplit
+            For Each UserVarElem In ExtConfig.UserVariableSplit
                 If UserVarElem.Valid Then
                     g_Logging.WriteLog("CONF", 0, 0, UserVarElem.ToString())
                 Else
@@ -54,7 +54,7 @@ Module SE_Additional_Vars
             g_Logging.WriteLog("CONF", 0, 0, "::Variable Publishing:: OFF")
         End If
 
-        GlobalMainConfig = Nothing
+        ExtConfig = Nothing
     End Sub
 
     '##############################################################################################################################################################################
@@ -62,15 +62,14 @@ Module SE_Additional_Vars
     '##############################################################################################################################################################################
     Public Sub SetUserProperties(ByRef oDoc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument)
 
-        Dim dMillSize As Double
+        Dim dValue As Double
         Dim i As Integer
         Dim oDimen As Dimension
         Dim oVar As variable
-        Dim lUnitsType As Integer
         Dim UserVarElem As VarSplitElement = Nothing
         Dim SEVars As Variables = Nothing
-        Dim oVOM As UnitsOfMeasure = Nothing
-        Dim dummy As Object = Nothing
+        Dim oUOM As UnitsOfMeasure = Nothing
+        Dim VarOrDim As Object = Nothing
 
         ' Returns before IndentLog, so an empty list leaves the log indent unchanged.
         If GConfig.GlobalConfigExtended.UserVariableSplit.Count = 0 Then Exit Sub
@@ -87,13 +86,13 @@ Module SE_Additional_Vars
             If bTestVariableExists(oDoc, UserVarElem.VariableRealName) = True Then
                 g_Logging.WriteLog("UVAR", 4, "SetUserVariable: " & UserVarElem.VariableRealName)
                 ' When Translate returns Nothing, no property is written and none is deleted.
-                dummy = SEVars.Translate(UserVarElem.VariableRealName)
+                VarOrDim = SEVars.Translate(UserVarElem.VariableRealName)
 
-                If oVOM Is Nothing Then oVOM = oDoc.UnitsOfMeasure
-                If dummy Is Nothing Then
-                ElseIf ToolBase.GetSEObjectCOMType(dummy) = 488188096 Then
-                    oDimen = TryCast(dummy, Dimension)
-                    dMillSize = oDimen.Value
+                If oUOM Is Nothing Then oUOM = oDoc.UnitsOfMeasure
+                If VarOrDim Is Nothing Then
+                ElseIf ToolBase.GetSEObjectCOMType(VarOrDim) = 488188096 Then
+                    oDimen = TryCast(VarOrDim, Dimension)
+                    dValue = oDimen.Value
 
                     oDimen.Expose = 0
                     If oDimen.DimensionType = 3 _
@@ -104,12 +103,11 @@ Module SE_Additional_Vars
                         ' not the shared configured element used for later documents.
                         Dim elem As VarSplitElement = GConfig.GlobalConfigExtended.UserVariableSplit(i).ShallowCopy()
                         elem.UnitType = 2
-                        Call SplitValueProperties.SetSplitUnitProperties(elem, dMillSize, oDoc, oVOM, True, 0)
+                        Call SplitValueProperties.SetSplitUnitProperties(elem, dValue, oDoc, oUOM, True, 0)
                     Else
-                        lUnitsType = 1
                         ' Other dimension types use the configured element unchanged and follow
                         ' the g_UseSolidEdgeUnits setting.
-                        Call SplitValueProperties.SetSplitUnitProperties(GConfig.GlobalConfigExtended.UserVariableSplit(i), dMillSize, oDoc, oVOM, g_UseSolidEdgeUnits, 0)
+                        Call SplitValueProperties.SetSplitUnitProperties(GConfig.GlobalConfigExtended.UserVariableSplit(i), dValue, oDoc, oUOM, g_UseSolidEdgeUnits, 0)
                     End If
 
                     ToolBase.ReleaseCOM(oDimen)
@@ -118,16 +116,16 @@ Module SE_Additional_Vars
                     ' variable's own unit type.
                     Dim elem As VarSplitElement = GConfig.GlobalConfigExtended.UserVariableSplit(i).ShallowCopy()
 
-                    oVar = TryCast(dummy, variable)
+                    oVar = TryCast(VarOrDim, variable)
                     oVar.Expose = 0
-                    dMillSize = oVar.Value
+                    dValue = oVar.Value
 
                     If GetVariableUOM(elem, oVar) Then
-                        Call SplitValueProperties.SetSplitUnitProperties(elem, dMillSize, oDoc, oVOM, g_UseSolidEdgeUnits, 0)
+                        Call SplitValueProperties.SetSplitUnitProperties(elem, dValue, oDoc, oUOM, g_UseSolidEdgeUnits, 0)
                     Else
                         g_Logging.WriteLog("UVAR", 4, "Variable with unsupported unit, use SE Units: " & UserVarElem.VariableRealName)
                         ' True forces Solid Edge units whatever g_UseSolidEdgeUnits says.
-                        Call SplitValueProperties.SetSplitUnitProperties(elem, dMillSize, oDoc, oVOM, True, 0) 'use solid edge units
+                        Call SplitValueProperties.SetSplitUnitProperties(elem, dValue, oDoc, oUOM, True, 0) 'use solid edge units
                     End If
                     ToolBase.ReleaseCOM(oVar)
                 End If
@@ -142,8 +140,8 @@ Module SE_Additional_Vars
         Next
 
         ToolBase.ReleaseCOM(SEVars)
-        ToolBase.ReleaseCOM(dummy)
-        ToolBase.ReleaseCOM(oVOM)
+        ToolBase.ReleaseCOM(VarOrDim)
+        ToolBase.ReleaseCOM(oUOM)
 
 
         g_Logging.WriteLog("UVAR", 2, "End SetUserVariables")

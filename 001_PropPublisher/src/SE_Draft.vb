@@ -224,7 +224,7 @@ Module SE_Draft
     Private Function FormatScaleList(ByVal ViewScales As Dictionary(Of Double, String), ByVal MainScale As Double) As String
         Dim ret As String
         Dim VS As List(Of Double)
-        Dim Sep As Boolean
+        Dim IsFirst As Boolean
         Dim i As Integer
 
         ret = ""
@@ -235,15 +235,15 @@ Module SE_Draft
 
 
         If (VS.Count > 1) Then
-            ' Sep stays True until the first entry is written, so no " ; " comes before it.
-            Sep = True
+            ' IsFirst stays True until the first entry is written, so no " ; " comes before it.
+            IsFirst = True
             VS.Sort()
             ret &= " ( "
             For i = 0 To VS.Count - 1
                 If (VS.Item(i) <> MainScale) Then
-                    If (Not Sep) Then ret &= " ; "
+                    If (Not IsFirst) Then ret &= " ; "
                     ret &= ViewScales.Item(VS.Item(i))
-                    Sep = False
+                    IsFirst = False
                 End If
             Next
             ret &= " )"

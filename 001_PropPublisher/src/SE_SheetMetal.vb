@@ -133,12 +133,12 @@ Module SE_SheetMetal
         Dim IsFlatModuleActive As Boolean
         Dim IsDesignModuleActive As Boolean
 
-        Dim MBDesignPartCount As Integer
+        Dim MBConstrCount As Integer
         Dim MBSheetMetalCount As Integer
         Dim MBFlatSheetMetalCount As Integer
         Dim MBPartCount As Integer
 
-        Dim ActPropsRetrieved As Boolean
+        Dim CutVelocityVarFound As Boolean
 
         Dim BendCount As Integer
         Dim CutLength As Double
@@ -153,7 +153,7 @@ Module SE_SheetMetal
         Dim oVar As SolidEdgeFramework_VALRETIA.variable
         Dim oUOM As SolidEdgeFramework_VALRETIA.UnitsOfMeasure = Nothing
 
-        Dim CutTimeRetrieved As Boolean
+        Dim CutLengthVarFound As Boolean
         Dim CalculateBending As Boolean
 
         Dim oDim As SolidEdgeFrameworkSupport_VALRETIA.Dimension
@@ -163,8 +163,8 @@ Module SE_SheetMetal
 
         oVar = Nothing
         oDim = Nothing
-        CutTimeRetrieved = False
-        ActPropsRetrieved = False
+        CutLengthVarFound = False
+        CutVelocityVarFound = False
 
         ' Every return path below calls UnindentLog so the log indentation stays balanced.
         g_Logging.IndentLog()
@@ -177,7 +177,7 @@ Module SE_SheetMetal
         If (ForceRecalculation Or IsDocModified) Then
             'If true then read the current properties from the solid edge document
             '--------------------------------------------------------------------
-            Multibody.IsMultiBody(oDoc, MBPartCount, MBSheetMetalCount, MBDesignPartCount, MBFlatSheetMetalCount, IsDesignModuleActive)
+            Multibody.IsMultiBody(oDoc, MBPartCount, MBSheetMetalCount, MBConstrCount, MBFlatSheetMetalCount, IsDesignModuleActive)
             IsFlatModuleActive = (MBFlatSheetMetalCount > 0)
 
             ' In the design module exactly one sheet metal body is required. With two or more, the
@@ -321,7 +321,7 @@ Module SE_SheetMetal
                 If Not oVar Is Nothing Then
                     ' The cut time formula further down is set up only when this cut length
                     ' variable was obtained.
-                    CutTimeRetrieved = True
+                    CutLengthVarFound = True
                     If oVar.Value <> CutLength Then
                         oVar.Value = CutLength
                     End If
@@ -342,7 +342,7 @@ Module SE_SheetMetal
                             Dim txtValue As String = "" ' Leerer Vertreter
                             ' Set before the formula is applied, so it stays True even if the
                             ' formula fails and falls back to "1.0".
-                            ActPropsRetrieved = True
+                            CutVelocityVarFound = True
 
                             ' An existing formula is never overwritten, so one edited in the
                             ' document is kept.
@@ -365,7 +365,7 @@ Module SE_SheetMetal
 
                 ' Cut time is set up only when both the cut velocity and cut length variables were
                 ' obtained in this run.
-                If _CutTimePublish.VariableEnabled And ActPropsRetrieved And CutTimeRetrieved Then
+                If _CutTimePublish.VariableEnabled And CutVelocityVarFound And CutLengthVarFound Then
                     FoundSplitFileProperties = True
                     g_Logging.WriteLog(LogManager.LogLevelConstants.High, "Variable: " & oDoc.Name & " Cut Time Formula: " & _CutTimeFormula)
 
@@ -430,7 +430,7 @@ Module SE_SheetMetal
                 End If
                 '-----------------------------------------------------------------------------------
                 ' Cut Velocity->Property
-                If _CutVelocityPublish.PropertyEnabled And ActPropsRetrieved And CalculateBending Then
+                If _CutVelocityPublish.PropertyEnabled And CutVelocityVarFound And CalculateBending Then
                     FoundSplitFileProperties = True
                     Try
                         ' The value is read back through the variable's real name so the evaluated
@@ -449,7 +449,7 @@ Module SE_SheetMetal
                 '-------------------------------------------------------------------------------------
 
                 ' Cut Time->Property
-                If _CutTimePublish.PropertyEnabled And CutTimeRetrieved And ActPropsRetrieved And CalculateBending Then
+                If _CutTimePublish.PropertyEnabled And CutLengthVarFound And CutVelocityVarFound And CalculateBending Then
                     FoundSplitFileProperties = True
                     Try
                         ' Same rule as cut velocity: a cut time that cannot be read removes its

@@ -241,7 +241,7 @@ Module Tool_Commons
 
         ' True when the physical step reports new values. The sheet-metal step also receives this
         ' value.
-        Dim NewPropCount As Boolean = False
+        Dim PhysValuesChanged As Boolean = False
         Dim HasSheetMetalExports As Boolean = False
         ' Never set to False, so the function always returns True.
         Dim ProcessOK As Boolean = True
@@ -266,20 +266,20 @@ Module Tool_Commons
                     If _ProgOptions.GlobalConfigMain.EnablePhysical Then
                         g_Logging.WriteLog("APP ", 2, "Calculate Part Physical: " & oDoc.Name & IIf(oDoc.ReadOnly, ", is read only", ", is writable").ToString)
                         SetStatusBar(eSEApp, 1, oDoc.Name.ToString)
-                        NewPropCount = SE_Physikalisch.SetPartPhysicalAttributes(PartDoc, ForceRecalculation)
+                        PhysValuesChanged = SE_Physikalisch.SetPartPhysicalAttributes(PartDoc, ForceRecalculation)
                     End If
 
                     If _ProgOptions.GlobalConfigMain.EnableSheetMetal Then
                         g_Logging.WriteLog("APP ", 2, "Calculate SheetMetal Properties in Part: " & oDoc.Name)
                         SetStatusBar(eSEApp, 3, oDoc.Name.ToString)
                         ' Runs after the physical step and receives its result.
-                        HasSheetMetalExports = SE_SheetMetal.SetSheetMetalAttributes(oDoc, NewPropCount)
+                        HasSheetMetalExports = SE_SheetMetal.SetSheetMetalAttributes(oDoc, PhysValuesChanged)
                     End If
 
                     ' The stored geometric version is refreshed only when something was written,
                     ' and IsDocumentGeoChanged compares against it. Example: stored "41" with the
                     ' document at 42 reads as changed, and after recalculation "42" is stored.
-                    If NewPropCount Or HasSheetMetalExports Then
+                    If PhysValuesChanged Or HasSheetMetalExports Then
                         g_Logging.WriteLog(3, "New Geo.Version: " & PartDoc.GeometricVersion)
                         SEProperties.SetDocCustomProperty(oDoc, "__PAP_Phys_Version", CStr(PartDoc.GeometricVersion))
                     End If
@@ -297,16 +297,16 @@ Module Tool_Commons
                         g_Logging.WriteLog("APP ", 2, "Calculate SheetMetal Physical: " & oDoc.Name & IIf(oDoc.ReadOnly, ", is read only", ", is writable").ToString)
 
                         SetStatusBar(eSEApp, 2, oDoc.Name.ToString)
-                        NewPropCount = SE_Physikalisch.SetPartPhysicalAttributes(WorkDoc, ForceRecalculation)
+                        PhysValuesChanged = SE_Physikalisch.SetPartPhysicalAttributes(WorkDoc, ForceRecalculation)
                     End If
 
                     If _ProgOptions.GlobalConfigMain.EnableSheetMetal Then
                         g_Logging.WriteLog("APP ", 2, "Calculate SheetMetal Properties: " & oDoc.Name)
                         SetStatusBar(eSEApp, 3, oDoc.Name.ToString)
-                        HasSheetMetalExports = SE_SheetMetal.SetSheetMetalAttributes(oDoc, NewPropCount)
+                        HasSheetMetalExports = SE_SheetMetal.SetSheetMetalAttributes(oDoc, PhysValuesChanged)
                     End If
 
-                    If NewPropCount Or HasSheetMetalExports Then
+                    If PhysValuesChanged Or HasSheetMetalExports Then
                         g_Logging.WriteLog(3, "New Geo.Version: " & WorkDoc.GeometricVersion)
                         SEProperties.SetDocCustomProperty(oDoc, "__PAP_Phys_Version", CStr(WorkDoc.GeometricVersion))
                     End If
@@ -325,8 +325,8 @@ Module Tool_Commons
                     If _ProgOptions.GlobalConfigMain.EnableAssembly Then
                         g_Logging.WriteLog("APP ", 2, "Calculate Asm Properties: " & oDoc.Name & IIf(oDoc.ReadOnly, ", is read only", ", is writable").ToString)
                         SetStatusBar(eSEApp, 4, oDoc.Name.ToString)
-                        NewPropCount = SE_Asm.SetAsmPhysicalAttributes(WorkDoc, ForceRecalculation)
-                        If NewPropCount Then
+                        PhysValuesChanged = SE_Asm.SetAsmPhysicalAttributes(WorkDoc, ForceRecalculation)
+                        If PhysValuesChanged Then
                             g_Logging.WriteLog(3, "New Geo.Version: " & WorkDoc.GeometricVersion)
                             SEProperties.SetDocCustomProperty(oDoc, "__PAP_Phys_Version", CStr(WorkDoc.GeometricVersion))
                         End If
@@ -369,13 +369,13 @@ Module Tool_Commons
             g_Logging.WriteLog("APP ", 2, "PropertyMapping: " & oDoc.Name)
 
             'Autor abfragen und mit Mapping Namen ersetzen
-            Dim safearray_value As String
+            Dim CurrentAuthor As String
             Dim AutorName As String
             Dim AutorMap As String = ""
-            safearray_value = SEProperties.GetDocPropertyByID(oDoc, SEProperties.eFileProperties.igFilePropAuthor, AutorMap)
+            CurrentAuthor = SEProperties.GetDocPropertyByID(oDoc, SEProperties.eFileProperties.igFilePropAuthor, AutorMap)
             ' The author is replaced only on the first save or when it is empty. Otherwise the
             ' existing author is kept.
-            If IsFirstSave Or safearray_value = "" Then
+            If IsFirstSave Or CurrentAuthor = "" Then
                 AutorName = GetUserName()
                 AutorMap = _ProgOptions.GlobalConfigExtended.GetUserByName(AutorName)
                 g_Logging.WriteLog("MAP ", 2, String.Format("Change Autor: {0} ({1}) ", AutorMap, AutorName))

@@ -184,7 +184,7 @@ Module SplitValueProperties
                                       ByVal oDoc As Object, ByVal oUOM As SolidEdgeFramework_VALRETIA.UnitsOfMeasure,
                                       ByVal bUseSEUnits As Boolean, Optional ByVal UnitSubIndex As Integer = 0)
         Dim sUnit As String = ""
-        Dim length As Double
+        Dim ConvertedValue As Double
 
         ' An element without a real property name is skipped: nothing is written or logged.
         If SplitElement Is Nothing Then
@@ -202,13 +202,13 @@ Module SplitValueProperties
         g_Logging.WriteLog("SPLT", 4, String.Format("Set Prop.: {0} , unit type: {1}, value: {2}, round: {3}",
                                                     SplitElement.ToString(), SplitElement.UnitType, dValue, SplitElement.ValueRoundDecimals))
 
-        length = CalculateValueAndUnit(dValue, SplitElement, bUseSEUnits, oUOM, UnitSubIndex, sUnit)
+        ConvertedValue = CalculateValueAndUnit(dValue, SplitElement, bUseSEUnits, oUOM, UnitSubIndex, sUnit)
 
         ' Writes the converted number first and then the unit text as a separate custom property.
-        VALRETIA.SolidEdge.Basic.SEProperties.SetDocCustomProperty(oDoc, SplitElement.PropValRealName, length)
+        VALRETIA.SolidEdge.Basic.SEProperties.SetDocCustomProperty(oDoc, SplitElement.PropValRealName, ConvertedValue)
         VALRETIA.SolidEdge.Basic.SEProperties.SetDocCustomProperty(oDoc, SplitElement.PropUOMName, sUnit)
         g_Logging.WriteLog("SPLT", 4, String.Format("Set Prop.: {0}, Unit: {1}>, value: {2:0.#######} {3}",
-                                                    SplitElement.PropValRealName, SplitElement.PropUOMRealName, length, sUnit))
+                                                    SplitElement.PropValRealName, SplitElement.PropUOMRealName, ConvertedValue, sUnit))
 
         g_Logging.UnindentLog()
     End Sub
@@ -235,9 +235,8 @@ Module SplitValueProperties
                                            ByVal UseSEUnits As Boolean, ByVal UOM As SolidEdgeFramework_VALRETIA.UnitsOfMeasure,
                                            ByVal UnitSubIndex As Integer, ByRef UnitString As String) As Double
         Dim ValueString As String
-        Dim length As Double
+        Dim ConvertedValue As Double
         Dim ValueFactor As Double
-        Dim RoundDecimals As Integer
 
         ' Either Solid Edge formats the value through the units object, or the configured factors
         ' are used. With no units object the result is 0 and UnitString is left as the caller
@@ -245,8 +244,8 @@ Module SplitValueProperties
         If UseSEUnits Then
             If UOM IsNot Nothing Then
                 ValueString = UOM.FormatUnit(SplitElement.UnitType, dValue).ToString
-                GetValueAndUnit(ValueString, length, UnitString)
-                CalculateValueAndUnit = length
+                GetValueAndUnit(ValueString, ConvertedValue, UnitString)
+                CalculateValueAndUnit = ConvertedValue
             Else
                 CalculateValueAndUnit = 0
             End If
@@ -257,9 +256,8 @@ Module SplitValueProperties
             Else
                 ' Rounding happens only here, with the element's decimals. The formatted path
                 ' keeps the precision of the formatted text.
-                length = dValue * ValueFactor
-                RoundDecimals = SplitElement.ValueRoundDecimals
-                CalculateValueAndUnit = CalcRound(length, RoundDecimals)
+                ConvertedValue = dValue * ValueFactor
+                CalculateValueAndUnit = CalcRound(ConvertedValue, SplitElement.ValueRoundDecimals)
             End If
         End If
     End Function
