@@ -335,19 +335,19 @@ Public Class VALRETIATool
     End Function
 
     Private Sub ShowLangFileError(RC As Integer, Tip As String, ByRef FoundError As Boolean)
-        Dim tmp As String = ""
+        Dim Message As String = ""
 
         ' Codes 1 to 3 get a specific text. Any other nonzero code still shows a box and sets
         ' FoundError.
         If RC <> 0 Then
             If RC = 1 Then
-                tmp = "Key: " + Tip + " not found"
+                Message = "Key: " + Tip + " not found"
             ElseIf RC = 2 Then
-                tmp = "Substitute error: " + Tip
+                Message = "Substitute error: " + Tip
             ElseIf RC = 3 Then
-                tmp = "Value error: " + Tip
+                Message = "Value error: " + Tip
             End If
-            MsgBox(tmp, vbExclamation, "AdvProp")
+            MsgBox(Message, vbExclamation, "AdvProp")
             FoundError = True
         End If
 
@@ -800,7 +800,7 @@ Public Class SplitElement
             Return (_PRawValName)
         End Get
         Set(value As String)
-            Dim tmp() As String
+            Dim ColParts() As String
             Dim Parms() As String
             Dim roundValue As Integer
 
@@ -822,14 +822,14 @@ Public Class SplitElement
             Else
                 'split and shorten the property number if it contains decimals
                 If _PValName.Contains("|") Then
-                    tmp = _PValName.Split(CChar("|"))
+                    ColParts = _PValName.Split(CChar("|"))
                     ' An empty or blank collection part, as in "|Title", keeps the current
                     ' collection name, which starts as "Custom". Only the segment after the first
                     ' "|" is used as the name; any further segments are dropped.
-                    If Not String.IsNullOrEmpty(tmp(0).Trim) Then
-                        _PColName = tmp(0)
+                    If Not String.IsNullOrEmpty(ColParts(0).Trim) Then
+                        _PColName = ColParts(0)
                     End If
-                    _PValName = tmp(1)
+                    _PValName = ColParts(1)
                 End If
                 If _PValName.Contains(":") Then
                     Parms = _PValName.Split(CChar(":"))
@@ -960,24 +960,24 @@ Public Class VarSplitElement
     Public Sub New(NameString As String, Separator As Char)
         MyBase.New()
 
-        Dim tmp() As String
+        Dim Parts() As String
 
         ' Expects Variable[sep Property[sep Unit]]. For example "Len;Custom|Length:3;LenUnit" with
         ' ";" gives variable Len, property Length in collection Custom rounded to 3, and unit
         ' LenUnit. An empty string splits into one empty part and fails with "No value for
         ' variable name."
-        tmp = Split(NameString, CStr(Separator))
+        Parts = Split(NameString, CStr(Separator))
         ' Four or more parts are rejected without touching any property, so only the syntax error
         ' message is set.
-        If tmp.Length >= 1 And tmp.Length <= 3 Then
-            Me.VariableName = tmp(0)
+        If Parts.Length >= 1 And Parts.Length <= 3 Then
+            Me.VariableName = Parts(0)
             ' The unit is assigned "" before the property, so a two-part string always leaves the
             ' unit name empty.
             Me.PropUOMName = ""
-            If tmp.Length > 1 Then
-                Me.PropValName = tmp(1)
-                If tmp.Length > 2 Then
-                    Me.PropUOMName = tmp(2)
+            If Parts.Length > 1 Then
+                Me.PropValName = Parts(1)
+                If Parts.Length > 2 Then
+                    Me.PropUOMName = Parts(2)
                 End If
             End If
             Me.Validate(True)
@@ -1103,16 +1103,12 @@ Public Class VarSplitElement
     End Property
 
     Public Overrides Function ToString() As String
-        Dim tmp As String
-        Dim RetValue As String
         ' For example: Variable:<!Len>/delete(1) no publish => Property Number:<...>.
-        tmp = "Variable:<{0}>{1}({2}){3} => {4}"
-        RetValue = String.Format(tmp, VariableName, _
+        Return String.Format("Variable:<{0}>{1}({2}){3} => {4}", VariableName, _
                               IIf(VariableDelete, "/delete", ""), _
                               UnitType, _
                               IIf(VariablePublishEnabled, String.Format(" publish:<{0}>", VariablePublishName), " no publish"), _
                               MyBase.ToString)
-        Return (RetValue)
     End Function
 
 End Class

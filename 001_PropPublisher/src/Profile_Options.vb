@@ -80,11 +80,11 @@ Module ToolBase
     End Function
 
     ' Release reference to COM object
-    Friend Sub ReleaseCOM(ByVal [this] As Object)
+    Friend Sub ReleaseCOM(ByVal ComObject As Object)
         ' Nothing and objects that are no COM objects are skipped. This drops one reference of the
         ' runtime wrapper; once its count reaches zero, no variable holding the same object may use it.
-        If Not [this] Is Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject([this]) Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject([this])
+        If Not ComObject Is Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(ComObject) Then
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(ComObject)
         End If
     End Sub
 
@@ -204,13 +204,13 @@ Public Class PBUToolInfo
         Catch
         End Try
 
-        m_ToolName = CStr(m_Nls.GetNLString("PBUTool.ToolName", nRC, Nothing))
+        m_ToolName = m_Nls.GetNLString("PBUTool.ToolName", nRC, Nothing)
         ' nRC above 0 means the key lookup failed, so the built-in constants are kept. This runs
         ' even when loading failed.
         If nRC > 0 Then
             m_ToolName = MY_NAME    ' 'will be replaced by value in language file after localisation
         End If
-        m_ToolDescription = CStr(m_Nls.GetNLString("PBUTool.ToolDesc", nRC, Nothing))
+        m_ToolDescription = m_Nls.GetNLString("PBUTool.ToolDesc", nRC, Nothing)
         If nRC > 0 Then
             m_ToolDescription = MY_DESC   ' 'will be replaced by value in language file after localisation
         End If
@@ -218,18 +218,18 @@ Public Class PBUToolInfo
     End Function
 
     Private Sub ShowLangFileError(RC As Integer, Tip As String, ByRef FoundError As Boolean)
-        Dim ErrorCode As String = ""
+        Dim Message As String = ""
         If RC = 0 Then
             ' key found
         Else
             If RC = 1 Then
-                ErrorCode = "Key: " & Tip & " not found"
+                Message = "Key: " & Tip & " not found"
             ElseIf RC = 2 Then
-                ErrorCode = "Substitute error: " & Tip
+                Message = "Substitute error: " & Tip
             ElseIf RC = 3 Then
-                ErrorCode = "Value error: " & Tip
+                Message = "Value error: " & Tip
             End If
-            MsgBox(ErrorCode, MsgBoxStyle.Exclamation, MY_NAME)
+            MsgBox(Message, MsgBoxStyle.Exclamation, MY_NAME)
             FoundError = True
         End If
     End Sub

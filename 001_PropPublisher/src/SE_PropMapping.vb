@@ -30,7 +30,7 @@ Module SE_PropMapping
         Dim j, Length As Integer
         Dim ok As Boolean
         Dim TempConfig As ToolGlobalPropertiesExtended
-        Dim TempString() As String, TempMappingName() As String
+        Dim KeyParts() As String, MappingParts() As String
         Dim TempUser As UserTranslation
 
 
@@ -55,11 +55,11 @@ Module SE_PropMapping
             ' KeyProperty has the form "Collection|Property|Value". "Custom|Status|Released"
             ' matches only that value. "ArticleNumber" means Custom|ArticleNumber with any value.
             ' An empty string gives no key, and the rule always applies.
-            TempString = TempConfig.PropertyMappings(j).KeyProperty.Split("|"c)
+            KeyParts = TempConfig.PropertyMappings(j).KeyProperty.Split("|"c)
 
-            If TempString.Length <= 1 Then
+            If KeyParts.Length <= 1 Then
 
-                If TempString(0) = "" Then
+                If KeyParts(0) = "" Then
                     aMappings(j) = New cMapping
                     aMappings(j).sKeyColl = ""
                     aMappings(j).sKeyProp = ""
@@ -67,15 +67,15 @@ Module SE_PropMapping
                 Else
                     aMappings(j) = New cMapping
                     aMappings(j).sKeyColl = "Custom"
-                    aMappings(j).sKeyProp = TempString(0)
+                    aMappings(j).sKeyProp = KeyParts(0)
 
                 End If
 
-            ElseIf TempString.Length >= 2 Then
+            ElseIf KeyParts.Length >= 2 Then
 
                 aMappings(j) = New cMapping
-                aMappings(j).sKeyColl = TempString(0)
-                aMappings(j).sKeyProp = TempString(1)
+                aMappings(j).sKeyColl = KeyParts(0)
+                aMappings(j).sKeyProp = KeyParts(1)
 
                 If aMappings(j).sKeyColl = "" Or aMappings(j).sKeyProp = "" Then
                     ok = False
@@ -88,8 +88,8 @@ Module SE_PropMapping
             End If
 
             ' A trailing "|" sets sKeyValue to "", which then matches only an empty key value.
-            If TempString.Length >= 3 Then
-                aMappings(j).sKeyValue = TempString(2)
+            If KeyParts.Length >= 3 Then
+                aMappings(j).sKeyValue = KeyParts(2)
 
             End If
 
@@ -101,13 +101,13 @@ Module SE_PropMapping
 
                     ' Mapping has the form "Destination:Template". Text after a second colon is
                     ' ignored, so a template cannot contain ':'.
-                    TempMappingName = GConfig.GlobalConfigExtended.PropertyMappings(j).Mapping.Split(":"c)
+                    MappingParts = GConfig.GlobalConfigExtended.PropertyMappings(j).Mapping.Split(":"c)
 
-                    If TempMappingName.Length > 1 Then
+                    If MappingParts.Length > 1 Then
 
                         Dim DestProp() As String
 
-                        DestProp = TempMappingName(0).Split("|"c)
+                        DestProp = MappingParts(0).Split("|"c)
                         If DestProp.Length > 1 Then
                             .sDestColl = DestProp(0)
                             .sDestProp = DestProp(1)
@@ -122,7 +122,7 @@ Module SE_PropMapping
                                 .sDestColl = "Custom"
                             End If
                         End If
-                        .sMapping = TempMappingName(1)
+                        .sMapping = MappingParts(1)
                     Else
                         ' mapping including no : -> no destination property -> no mapping
                         ok = False

@@ -25,11 +25,11 @@ Imports System.ComponentModel
     ''' it returns StandardUsername.
     ''' </summary>
     Function GetUserByName(ByVal sUsername As String) As String
-        For Each sElement As UserTranslation In User
+        For Each Translation As UserTranslation In User
             ' Lowering both sides makes the comparison case-insensitive. The first matching entry
             ' wins, so later duplicates are ignored. A Nothing sUsername or WindowsUserName throws
             ' here.
-            If sElement.WindowsUserName.ToLower = sUsername.ToLower Then Return sElement.TranslatedUserName
+            If Translation.WindowsUserName.ToLower = sUsername.ToLower Then Return Translation.TranslatedUserName
         Next
         Return StandardUsername
     End Function

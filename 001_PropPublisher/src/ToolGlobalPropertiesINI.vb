@@ -1415,7 +1415,6 @@ Friend Class ToolGlobalPropertiesINI
         ' exist and the read throws IndexOutOfRangeException.
         Dim key As String() = OptionName.Split("\")
         Dim addEntry As OptionEntry
-        Dim ex As Exception
 
         ' With CreateValue, a default is written only when the entry is missing, so existing
         ' values are never overwritten. The value just written is then read back by the next call.
@@ -1435,7 +1434,7 @@ Friend Class ToolGlobalPropertiesINI
             If addEntry.Value = DefaultVal Then
                 addEntry.IsDefault = True
             End If
-        Catch ex
+        Catch
         End Try
 
         ' The first entry read under a name stays in the list. A later read of the same name
@@ -1457,7 +1456,6 @@ Friend Class ToolGlobalPropertiesINI
     Private Sub ReadOptionEntry(OptionName As String, DefaultVal As Object, ByRef OptionValue As Boolean)
 
         Dim optEntry As OptionEntry
-        Dim ex As Exception
 
         optEntry = AddOptionEntry(OptionName, DefaultVal, False)
         Try
@@ -1465,7 +1463,7 @@ Friend Class ToolGlobalPropertiesINI
             ' that is neither numeric nor True/False throws, and the field keeps its previous
             ' value.
             OptionValue = CBool(optEntry.Value)
-        Catch ex
+        Catch
 
         End Try
 
@@ -1474,7 +1472,6 @@ Friend Class ToolGlobalPropertiesINI
     Private Sub ReadOptionEntry(OptionName As String, DefaultVal As Object, ByRef OptionValue As Integer)
 
         Dim optEntry As OptionEntry
-        Dim ex As Exception
 
         optEntry = AddOptionEntry(OptionName, DefaultVal, False)
         Try
@@ -1482,7 +1479,7 @@ Friend Class ToolGlobalPropertiesINI
             ' not numeric throws, the exception is swallowed, and the field keeps its previous
             ' value.
             OptionValue = CInt(optEntry.Value)
-        Catch ex
+        Catch
 
         End Try
 
@@ -1491,14 +1488,13 @@ Friend Class ToolGlobalPropertiesINI
     Private Sub ReadOptionEntry(OptionName As String, DefaultVal As Object, ByRef OptionValue As String)
 
         Dim optEntry As OptionEntry
-        Dim ex As Exception
 
         optEntry = AddOptionEntry(OptionName, DefaultVal, False)
         Try
             ' DirectCast does no conversion. If the profile returned anything other than a String,
             ' the cast throws and the field keeps its previous value.
             OptionValue = DirectCast(optEntry.Value, String)
-        Catch ex
+        Catch
 
         End Try
 
@@ -1525,9 +1521,9 @@ Friend Class ToolGlobalPropertiesINI
     Private Function GetProfileValueByType(TheProfile As AMS.Profile.Profile, ProfileSect As String, ProfileEntry As String, DefaultValue As Object) As Object
 
         Dim ReturnValue As Object = Nothing
-        Dim DateTimeFormat As System.Globalization.CultureInfo
-        Dim ei As Object
-        Dim oVal As Object
+        Dim EnUsCulture As System.Globalization.CultureInfo
+        Dim RawValue As Object
+        Dim ParsedValue As Object
         ' DefaultValue must not be Nothing, because GetType on Nothing throws
         ' NullReferenceException. Its runtime type, not the declared Object, selects the branch
         ' below.
@@ -1543,18 +1539,18 @@ Friend Class ToolGlobalPropertiesINI
                 ' en-US fixes "." as the decimal separator and "," as the group separator,
                 ' whatever the Windows locale. With NumberStyles.Number, "5.8" reads as 5.8 and
                 ' "5,8" as 58.
-                DateTimeFormat = New System.Globalization.CultureInfo("en-US")
+                EnUsCulture = New System.Globalization.CultureInfo("en-US")
 
-                ei = TheProfile.GetValue(ProfileSect, ProfileEntry)
+                RawValue = TheProfile.GetValue(ProfileSect, ProfileEntry)
 
                 ' A missing entry yields DefaultValue.
-                If (ei Is Nothing) Then
+                If (RawValue Is Nothing) Then
                     ReturnValue = DefaultValue
                 Else
-                    oVal = CDbl(0)
+                    ParsedValue = CDbl(0)
 
-                    If Double.TryParse(ei.ToString, System.Globalization.NumberStyles.Number, DateTimeFormat, oVal) Then
-                        ReturnValue = oVal
+                    If Double.TryParse(RawValue.ToString, System.Globalization.NumberStyles.Number, EnUsCulture, ParsedValue) Then
+                        ReturnValue = ParsedValue
                     End If
 
                 End If
@@ -1562,16 +1558,16 @@ Friend Class ToolGlobalPropertiesINI
             Case "System.DateTime"
 
                 ' en-US reads the month before the day.
-                DateTimeFormat = New System.Globalization.CultureInfo("en-US")
+                EnUsCulture = New System.Globalization.CultureInfo("en-US")
 
-                ei = TheProfile.GetValue(ProfileSect, ProfileEntry)
+                RawValue = TheProfile.GetValue(ProfileSect, ProfileEntry)
 
-                If (ei Is Nothing) Then
+                If (RawValue Is Nothing) Then
                     ReturnValue = DefaultValue
                 Else
-                    oVal = New Date(599266080000000000)
-                    If DateTime.TryParse(ei.ToString, DateTimeFormat, System.Globalization.DateTimeStyles.None, oVal) Then
-                        ReturnValue = oVal
+                    ParsedValue = #1/1/1900#
+                    If DateTime.TryParse(RawValue.ToString, EnUsCulture, System.Globalization.DateTimeStyles.None, ParsedValue) Then
+                        ReturnValue = ParsedValue
                     End If
 
                 End If
@@ -1594,10 +1590,10 @@ Friend Class ToolGlobalPropertiesINI
     ''' </summary>
     Private Sub SetProfileValueByType(TheProfile As AMS.Profile.Profile, ProfileSect As String, ProfileEntry As String, Value As Object)
 
-        Dim DateTimeFormat As System.Globalization.CultureInfo
-        Dim oVal As Object = Nothing
+        Dim EnUsCulture As System.Globalization.CultureInfo
+        Dim ValueText As Object = Nothing
 
-        DateTimeFormat = New System.Globalization.CultureInfo("en-US")
+        EnUsCulture = New System.Globalization.CultureInfo("en-US")
 
         Dim ValName As String = Value.GetType.ToString
 
@@ -1609,12 +1605,12 @@ Friend Class ToolGlobalPropertiesINI
             Case "System.Double"
                 ' This is written with the same en-US culture that GetProfileValueByType parses
                 ' with, so a value round-trips. For example, 5.8 is stored as "5.8".
-                oVal = String.Format(DateTimeFormat, "{0:G}", Value)
-                TheProfile.SetValue(ProfileSect, ProfileEntry, oVal)
+                ValueText = String.Format(EnUsCulture, "{0:G}", Value)
+                TheProfile.SetValue(ProfileSect, ProfileEntry, ValueText)
 
             Case "System.DateTime"
-                oVal = String.Format(DateTimeFormat, "{0:G}", Value)
-                TheProfile.SetValue(ProfileSect, ProfileEntry, oVal)
+                ValueText = String.Format(EnUsCulture, "{0:G}", Value)
+                TheProfile.SetValue(ProfileSect, ProfileEntry, ValueText)
 
             Case Else
 
