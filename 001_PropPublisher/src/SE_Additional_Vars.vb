@@ -90,7 +90,7 @@ Module SE_Additional_Vars
 
                 If oUOM Is Nothing Then oUOM = oDoc.UnitsOfMeasure
                 If VarOrDim Is Nothing Then
-                ElseIf ToolBase.GetSEObjectCOMType(VarOrDim) = 488188096 Then
+                ElseIf ToolBase.GetSEObjectCOMType(VarOrDim) = ObjectType.igDimension Then
                     oDimen = TryCast(VarOrDim, Dimension)
                     dValue = oDimen.Value
 
@@ -99,10 +99,10 @@ Module SE_Additional_Vars
                         Or oDimen.DimensionType = 11 _
                         Or oDimen.DimensionType = 7 Then
                         g_Logging.WriteLog("UVAR", 4, "Angular dimension, use SE units " & UserVarElem.VariableRealName)
-                        ' Works on a copy so that forcing UnitType 2 affects only this call and
+                        ' Works on a copy so that forcing the angle unit affects only this call and
                         ' not the shared configured element used for later documents.
                         Dim elem As VarSplitElement = GConfig.GlobalConfigExtended.UserVariableSplit(i).ShallowCopy()
-                        elem.UnitType = 2
+                        elem.UnitType = UnitTypeConstants.igUnitAngle
                         Call SplitValueProperties.SetSplitUnitProperties(elem, dValue, oDoc, oUOM, True, 0)
                     Else
                         ' Other dimension types use the configured element unchanged and follow
@@ -155,7 +155,8 @@ Module SE_Additional_Vars
     ''' </summary>
     Private Function GetVariableUOM(ByVal varElement As VarSplitElement, ByVal Var As variable) As Boolean
         Select Case Var.UnitsType
-            Case 1, 58, 3, 56, 13, 4, 37
+            Case UnitTypeConstants.igUnitDistance, UnitTypeConstants.igUnitScalar, UnitTypeConstants.igUnitMass, UnitTypeConstants.igUnitVolume,
+                 UnitTypeConstants.igUnitArea, UnitTypeConstants.igUnitTime, UnitTypeConstants.igUnitVelocity
                 varElement.UnitType = Var.UnitsType
                 Return True
             Case Else

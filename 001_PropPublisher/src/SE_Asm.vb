@@ -68,17 +68,17 @@ Module SE_Asm
 
         _MassPublish.VariableName = "Mass"
         _MassPublish.VariablePublishName = oConfigModel.MassPropertyName
-        _MassPublish.UnitType = 3
+        _MassPublish.UnitType = SolidEdgeFramework_VALRETIA.UnitTypeConstants.igUnitMass
 
 
         _VolumePublish.VariableName = "Volume"
         _VolumePublish.VariablePublishName = oConfigModel.VolumePropertyName
-        _VolumePublish.UnitType = 56
+        _VolumePublish.UnitType = SolidEdgeFramework_VALRETIA.UnitTypeConstants.igUnitVolume
 
         _ToolSurfaceVarName = oConfigModel.SurfaceVariableName.Trim
         _SurfacePublish.VariableName = "Surface_Area"
         _SurfacePublish.VariablePublishName = oConfigModel.SurfacePropertyName
-        _SurfacePublish.UnitType = 13
+        _SurfacePublish.UnitType = SolidEdgeFramework_VALRETIA.UnitTypeConstants.igUnitArea
 
 
         _ParSurfaceEnabled = False

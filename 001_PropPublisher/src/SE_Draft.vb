@@ -23,7 +23,7 @@ Module SE_Draft
 
         GConfModel = GConfig.GlobalConfigModel
         _MainView.VariableName = GConfModel.DraftMainScaleVariableName
-        _MainView.UnitType = 58
+        _MainView.UnitType = UnitTypeConstants.igUnitScalar
         _MainView.PropValName = GConfModel.DraftMainScalePropertyNumName
         _MainViewPropertyLongName = GConfModel.DraftMainScalePropertyName.Trim
 

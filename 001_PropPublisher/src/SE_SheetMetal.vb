@@ -34,7 +34,7 @@ Module SE_SheetMetal
             ' Prepare Flat Publish Properties
             _ThicknessPublish.VariableName = "MaterialThickness"
             _ThicknessPublish.VariablePublishName = .ThicknessPropertyName
-            _ThicknessPublish.UnitType = 1 'UnitTypeConstants.igUnitLinear
+            _ThicknessPublish.UnitType = SolidEdgeFramework_VALRETIA.UnitTypeConstants.igUnitDistance
             _ThicknessPublish.PropValName = .ThicknessPropertyNumberName
             _ThicknessPublish.PropUOMName = .ThicknessPropertyUnitName
 
@@ -42,7 +42,7 @@ Module SE_SheetMetal
             ' SetSheetMetalAttributes.
             _BendRadiusPublish.VariableName = "BendRadius"
             _BendRadiusPublish.VariablePublishName = .BendRadiusPropertyName
-            _BendRadiusPublish.UnitType = 1 'UnitTypeConstants.igUnitLinear
+            _BendRadiusPublish.UnitType = SolidEdgeFramework_VALRETIA.UnitTypeConstants.igUnitDistance
             _BendRadiusPublish.PropValName = .BendRadiusPropertyNumberName
             _BendRadiusPublish.PropUOMName = .BendRadiusPropertyUnitName
 
@@ -51,10 +51,10 @@ Module SE_SheetMetal
             If .EnableSheetMetalPublishFlatDimension Then
                 _FlatXPropertyPublish.VariableName = .FlatXPropertyName
                 _FlatXPropertyPublish.PropValName = .FlatXPropertyNumberName
-                _FlatXPropertyPublish.UnitType = 1 'UnitTypeConstants.igUnitLinear
+                _FlatXPropertyPublish.UnitType = SolidEdgeFramework_VALRETIA.UnitTypeConstants.igUnitDistance
                 _FlatYPropertyPublish.VariableName = .FlatYPropertyName
                 _FlatYPropertyPublish.PropValName = .FlatYPropertyNumberName
-                _FlatYPropertyPublish.UnitType = 1 'UnitTypeConstants.igUnitLinear
+                _FlatYPropertyPublish.UnitType = SolidEdgeFramework_VALRETIA.UnitTypeConstants.igUnitDistance
             End If
             ' Both X and Y must be enabled. One flat side alone is never written or removed.
             mbSplitFlatPropEnabled = _FlatXPropertyPublish.PropertyEnabled And _FlatYPropertyPublish.PropertyEnabled
@@ -64,18 +64,18 @@ Module SE_SheetMetal
 
             _BendsPublish.VariableName = .BendsVariableName
             _BendsPublish.VariablePublishName = .BendsPropertyName
-            _BendsPublish.UnitType = 58
+            _BendsPublish.UnitType = SolidEdgeFramework_VALRETIA.UnitTypeConstants.igUnitScalar
             _BendsPublish.PropValName = .BendsPropertyNumberName
 
             _MaxBendLengthPublish.VariableName = .MaxBendLengthVariableName
             _MaxBendLengthPublish.VariablePublishName = .MaxBendLengthPropertyName
-            _MaxBendLengthPublish.UnitType = 1
+            _MaxBendLengthPublish.UnitType = SolidEdgeFramework_VALRETIA.UnitTypeConstants.igUnitDistance
             _MaxBendLengthPublish.PropValName = .MaxBendLengthPropertyNumberName
             _MaxBendLengthPublish.PropUOMName = .MaxBendLengthPropertyUnitName
 
             _CutLengthPublish.VariableName = .CutLengthVariableName
             _CutLengthPublish.VariablePublishName = .CutLengthPropertyName
-            _CutLengthPublish.UnitType = 1
+            _CutLengthPublish.UnitType = SolidEdgeFramework_VALRETIA.UnitTypeConstants.igUnitDistance
             _CutLengthPublish.PropValName = .CutLengthPropertyNumberName
             _CutLengthPublish.PropUOMName = .CutLengthPropertyUnitName
 
@@ -84,14 +84,14 @@ Module SE_SheetMetal
             _CutVelocityFormula = .CutVelocityFormula
             _CutVelocityPublish.VariableName = .CutVelocityVariableName
             _CutVelocityPublish.VariablePublishName = .CutVelocityPropertyName
-            _CutVelocityPublish.UnitType = 37
+            _CutVelocityPublish.UnitType = SolidEdgeFramework_VALRETIA.UnitTypeConstants.igUnitVelocity
             _CutVelocityPublish.PropValName = .CutVelocityPropertyNumberName
             _CutVelocityPublish.PropUOMName = .CutVelocityPropertyUnitName
 
             _CutTimeFormula = .CutTimeFormula
             _CutTimePublish.VariableName = .CutTimeVariableName
             _CutTimePublish.VariablePublishName = .CutTimePropertyName
-            _CutTimePublish.UnitType = 4
+            _CutTimePublish.UnitType = SolidEdgeFramework_VALRETIA.UnitTypeConstants.igUnitTime
             _CutTimePublish.PropValName = .CutTimePropertyNumberName
             _CutTimePublish.PropUOMName = .CutTimePropertyUnitName
 
