@@ -363,7 +363,7 @@ Public Class VALRETIATool
 
         If doc IsNot Nothing Then
             g_Logging.WriteLog("EVNT", 1, 0, _
-                               "BeforeDocumentSave  " + CType(theDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument).Name)
+                               "BeforeDocumentSave  " + doc.Name)
             ' A different file name starts a new first-save cycle. AfterDocumentSave ends it, and
             ' AfterDocChange resets it on switching documents.
             If doc.Name <> LastFilename Then

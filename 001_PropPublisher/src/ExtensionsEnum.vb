@@ -21,7 +21,7 @@ Module ExtensionsEnum
     ''' <returns>Integer Value</returns>
     <System.Runtime.CompilerServices.Extension> _
     Friend Function GetByEnumDescription(ByVal EnumConstant As [Enum], ByVal Descr As String) As Int32
-        Dim EnumValues As Object = System.[Enum].GetValues((EnumConstant.GetType()))
+        Dim EnumValues As Object = System.[Enum].GetValues(EnumConstant.GetType())
         For i As Integer = 0 To EnumValues.length - 1
             ' The first member in GetValues order wins when descriptions repeat.
             If GetEnumDescription(EnumValues(i)) = Descr Then
@@ -34,7 +34,7 @@ Module ExtensionsEnum
     End Function
     <System.Runtime.CompilerServices.Extension> _
     Friend Function HasEnumDescription(ByVal EnumConstant As [Enum], ByVal Descr As String) As Boolean
-        Dim EnumValues As Object = System.[Enum].GetValues((EnumConstant.GetType()))
+        Dim EnumValues As Object = System.[Enum].GetValues(EnumConstant.GetType())
         For i As Integer = 0 To EnumValues.length - 1
             If GetEnumDescription(EnumValues(i)) = Descr Then
                 Return True

@@ -103,7 +103,6 @@ Friend Class PropDialog
     ''' </remarks>
     Private Sub InitForm()
 
-        Dim FormSize As Size
         g_Logging.IndentLog() : g_Logging.WriteLog("DIAL", 3, "InitForm")
 
         'init Colors
@@ -175,17 +174,17 @@ Friend Class PropDialog
                 ' Materials can only be chosen for part documents. Drafts and assemblies show an
                 ' empty, disabled combo box.
                 If Not (SE_AskProperties.DialogData.bIsDraft Or SE_AskProperties.DialogData.bIsASM) Then
-                    ctrlToAdd = CType(CboMaterial, Control)
+                    ctrlToAdd = CboMaterial
                     CboMaterial.Enabled = True
                     LblMatTabs.Enabled = True
                 Else
-                    ctrlToAdd = CType(CboMaterial, Control)
+                    ctrlToAdd = CboMaterial
                     CboMaterial.Text = "" : CboMaterial.Enabled = False
                     LblMatTabs.Enabled = False
                 End If
             Else
                 newTextBox = New TextBox
-                ctrlToAdd = CType(newTextBox, Control)
+                ctrlToAdd = newTextBox
                 If MaxHeight < newTextBox.Height Then MaxHeight = newTextBox.Height
             End If
 
@@ -209,7 +208,7 @@ Friend Class PropDialog
 
             newLabel.Dock = DockStyle.Fill
             newLabel.TextAlign = ContentAlignment.MiddleLeft
-            ctrlToAdd.Anchor = CType(AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
+            ctrlToAdd.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
 
             ' There is only one filename button. The last field with FilenameConnect gets it, and
             ' the click handler uses its row to find the field to fill.
@@ -231,7 +230,7 @@ Friend Class PropDialog
         ' The height computed above becomes the minimum size, so the user can enlarge the form but
         ' not shrink it below that. Example: 5 fields, 34 px rows and no padding give 35+35+35 +
         ' 7*34 = 343.
-        FormSize = New Size(Width, Height) : MinimumSize = FormSize
+        MinimumSize = New Size(Width, Height)
 
         g_Logging.WriteLog("DIAL", 3, "Init Form done") : g_Logging.UnindentLog()
     End Sub 'InitForm
@@ -416,7 +415,7 @@ Friend Class PropDialog
             For numMat = 0 To MatTableNames.Count - 1
                 CtxMenu.Items.Add(MatTableNames(numMat))
                 With CType(CtxMenu.Items.Item(numMat), ToolStripMenuItem)
-                    .Checked = CBool(numMat = CurrentIndex)
+                    .Checked = (numMat = CurrentIndex)
                     .RightToLeft = Windows.Forms.RightToLeft.Inherit
                     ' ItemClicked reads the table index back from Tag.
                     .Tag = numMat
@@ -588,7 +587,7 @@ Friend Class PropDialog
         ' Tag holds the table index set in FillMaterialTableNames.
         Dim ClickedIndex = CType(CType(e.ClickedItem, ToolStripMenuItem).Tag, Integer)
         For numCtr As Integer = 0 To ContextMenuMaterialTables.Items.Count - 1
-            CType(ContextMenuMaterialTables.Items(numCtr), ToolStripMenuItem).Checked = CBool(numCtr = ClickedIndex)
+            CType(ContextMenuMaterialTables.Items(numCtr), ToolStripMenuItem).Checked = (numCtr = ClickedIndex)
         Next
         SE_AskProperties.MatTablesCurrentIndex = ClickedIndex
         If MatTableNames.Count > 0 Then

@@ -106,8 +106,8 @@ Friend Module SE_AskProperties
         'Werte für Dialog lesen
         DialogData.sCurrentFile = oDocument.FullName
         DialogData.sCurrentUser = GetUserName()
-        DialogData.bIsASM = CBool(oDocument.Type = SolidEdgeFramework.DocumentTypeConstants.igAssemblyDocument)
-        DialogData.bIsDraft = CBool(oDocument.Type = SolidEdgeFramework.DocumentTypeConstants.igDraftDocument)
+        DialogData.bIsASM = (oDocument.Type = SolidEdgeFramework.DocumentTypeConstants.igAssemblyDocument)
+        DialogData.bIsDraft = (oDocument.Type = SolidEdgeFramework.DocumentTypeConstants.igDraftDocument)
         DialogData.sFileAutorName = SEProperties.GetDocPropertyByID(oDocument, SEProperties.eFileProperties.igFileAuthor, sValue)
         DialogData.sCalculatedAutorName = GConfig.GlobalConfigExtended.GetUserByName(DialogData.sCurrentUser)
         ' PropertiesIntern is set up before any value is read, because every later step fills or

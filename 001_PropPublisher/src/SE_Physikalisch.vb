@@ -316,7 +316,7 @@ Module SE_Physikalisch
         ' bDoUpdate is True on every path that reaches this call. Whether a recompute happens
         ' therefore depends only on density and model status.
         If Not GetModelPhysicalProps(oDoc, dMass, dVolume, dSurface, dTmpAcc, dTmpDensity, bDoUpdate) Then
-            g_Logging.WriteLog("PHYS", 1, "phys.props. calculation fail in " & oDoc.FullName.ToString)
+            g_Logging.WriteLog("PHYS", 1, "phys.props. calculation fail in " & oDoc.FullName)
         Else
             bRetValue = True
         End If

@@ -265,13 +265,13 @@ Module Tool_Commons
 
                     If _ProgOptions.GlobalConfigMain.EnablePhysical Then
                         g_Logging.WriteLog("APP ", 2, "Calculate Part Physical: " & oDoc.Name & IIf(oDoc.ReadOnly, ", is read only", ", is writable").ToString)
-                        SetStatusBar(eSEApp, 1, oDoc.Name.ToString)
+                        SetStatusBar(eSEApp, 1, oDoc.Name)
                         PhysValuesChanged = SE_Physikalisch.SetPartPhysicalAttributes(PartDoc, ForceRecalculation)
                     End If
 
                     If _ProgOptions.GlobalConfigMain.EnableSheetMetal Then
                         g_Logging.WriteLog("APP ", 2, "Calculate SheetMetal Properties in Part: " & oDoc.Name)
-                        SetStatusBar(eSEApp, 3, oDoc.Name.ToString)
+                        SetStatusBar(eSEApp, 3, oDoc.Name)
                         ' Runs after the physical step and receives its result.
                         HasSheetMetalExports = SE_SheetMetal.SetSheetMetalAttributes(oDoc, PhysValuesChanged)
                     End If
@@ -296,13 +296,13 @@ Module Tool_Commons
                     If _ProgOptions.GlobalConfigMain.EnablePhysical Then
                         g_Logging.WriteLog("APP ", 2, "Calculate SheetMetal Physical: " & oDoc.Name & IIf(oDoc.ReadOnly, ", is read only", ", is writable").ToString)
 
-                        SetStatusBar(eSEApp, 2, oDoc.Name.ToString)
+                        SetStatusBar(eSEApp, 2, oDoc.Name)
                         PhysValuesChanged = SE_Physikalisch.SetPartPhysicalAttributes(WorkDoc, ForceRecalculation)
                     End If
 
                     If _ProgOptions.GlobalConfigMain.EnableSheetMetal Then
                         g_Logging.WriteLog("APP ", 2, "Calculate SheetMetal Properties: " & oDoc.Name)
-                        SetStatusBar(eSEApp, 3, oDoc.Name.ToString)
+                        SetStatusBar(eSEApp, 3, oDoc.Name)
                         HasSheetMetalExports = SE_SheetMetal.SetSheetMetalAttributes(oDoc, PhysValuesChanged)
                     End If
 
@@ -324,7 +324,7 @@ Module Tool_Commons
                     WorkDoc = oDoc
                     If _ProgOptions.GlobalConfigMain.EnableAssembly Then
                         g_Logging.WriteLog("APP ", 2, "Calculate Asm Properties: " & oDoc.Name & IIf(oDoc.ReadOnly, ", is read only", ", is writable").ToString)
-                        SetStatusBar(eSEApp, 4, oDoc.Name.ToString)
+                        SetStatusBar(eSEApp, 4, oDoc.Name)
                         PhysValuesChanged = SE_Asm.SetAsmPhysicalAttributes(WorkDoc, ForceRecalculation)
                         If PhysValuesChanged Then
                             g_Logging.WriteLog(3, "New Geo.Version: " & WorkDoc.GeometricVersion)
