@@ -754,11 +754,11 @@ Public Class TolTablePreferences
 
 #Region " Upgrade "
 
-    Friend Sub UpgradeFromPreviousVersion(ByVal oldCon As TolTablePreferences0)
+    Friend Sub UpgradeFromPreviousVersion(ByVal OldPrefs As TolTablePreferences0)
         ' Enums are converted by number through CType, so the numeric values of the enums above
         ' must keep matching the older type. A number with no matching member converts without
         ' error and is stored as is.
-        With oldCon
+        With OldPrefs
             Me.SelectPos = CType(.SelectPos, TablePosition)
             Me.AutoAlign = .AutoAlign
             Me.BottomL = .BottomL
@@ -796,7 +796,7 @@ Public Class TolTablePreferences
             Me.Schriftfarbe = .Schriftfarbe
 
             'here we changed a rule we can not copy, by problems with next preferences version
-            Me.FilePrefsVersion = 1
+            Me.FilePrefsVersion = ToolPrefsVersion
         End With
 
     End Sub
@@ -864,20 +864,19 @@ Public Class TolTablePreferences
             Dim SerialString As String = SEAtt.GetAttributeByName(DftSheet, ATTR_NAME_TOL_TAB)
             'Jetzt xml laden und Object herstellen
             Try
-                MyTabProp = FromXmlString(SerialString)
-                Return MyTabProp
+                Return FromXmlString(SerialString)
             Catch ex As Exception
 
                 ' XmlSerializer throws when the root element is not TolTableProperties1, and that
                 ' is what routes text in the older format here.
                 Try
-                    Dim myOldCon As TolTablePreferences0 = TolTablePreferences0.FromXmlString(SerialString)
+                    Dim OldPrefs As TolTablePreferences0 = TolTablePreferences0.FromXmlString(SerialString)
 
                     ' The new instance supplies the defaults for every setting the upgrade does
                     ' not copy, such as layer and group names, AllowTableMove, RandOffset and the
                     ' language settings.
                     MyTabProp = New TolTablePreferences()
-                    MyTabProp.UpgradeFromPreviousVersion(myOldCon)
+                    MyTabProp.UpgradeFromPreviousVersion(OldPrefs)
                     Return MyTabProp
                 Catch
                     Return Nothing
@@ -894,15 +893,12 @@ Public Class TolTablePreferences
     Public Shared Sub SavePasTabAttributes(ByRef DftSheet As SolidEdgeDraft_VALRETIA.Sheet, NewTabPreferences As TolTablePreferences)
 
         Dim SEAtt As New VALRETIA.SolidEdge.Model.SEAttributes
-        Dim serialString As String
 
         If DftSheet Is Nothing Then Exit Sub
         SEAtt.AttributeListName = ATTR_LIST_NAME
 
-        serialString = NewTabPreferences.ToXmlString
-
         'Jetzt alles serialisieren wir wollen weg von ImMailbox
-        SEAtt.SetAttributeByName(DftSheet, ATTR_NAME_TOL_TAB, serialString)
+        SEAtt.SetAttributeByName(DftSheet, ATTR_NAME_TOL_TAB, NewTabPreferences.ToXmlString)
     End Sub
 
     ''' <summary>
@@ -914,18 +910,17 @@ Public Class TolTablePreferences
     Friend Shared Function FromXmlString(ByVal serialString As String) As TolTablePreferences
         Dim mySerializer As New XmlSerializer(GetType(TolTablePreferences))
 
-        Dim ProfVals As TolTablePreferences = Nothing
+        Dim Prefs As TolTablePreferences = Nothing
         If serialString = "" Then
-            ProfVals = New TolTablePreferences
+            Prefs = New TolTablePreferences
         Else
             ' wir noch deserialisieren
             Using MyReader As New IO.StringReader(serialString)
-                Dim DeserialObject As Object = mySerializer.Deserialize(MyReader)
-                ProfVals = CType(DeserialObject, TolTablePreferences)
+                Prefs = CType(mySerializer.Deserialize(MyReader), TolTablePreferences)
             End Using
         End If
 
-        Return ProfVals
+        Return Prefs
     End Function
 
 

@@ -100,18 +100,18 @@ Public Class TolTablePreferences0
   ''' </summary>
   Friend Shared Function FromXmlString(serialString As String) As TolTablePreferences0
     Dim serializer As XmlSerializer
-    Dim prefList As TolTablePreferences0
+    Dim Prefs As TolTablePreferences0
     Dim theReader As StringReader
 
     serializer = New XmlSerializer(GetType(TolTablePreferences0))
     If serialString = "" Then
-      prefList = New TolTablePreferences0
+      Prefs = New TolTablePreferences0
     Else
       theReader = New StringReader(serialString)
-      prefList = CType(serializer.Deserialize(theReader), TolTablePreferences0)
+      Prefs = CType(serializer.Deserialize(theReader), TolTablePreferences0)
       theReader.Close()
     End If
-    Return prefList
+    Return Prefs
   End Function
 
   '---------- for automatic filling --------------------------
