@@ -98,8 +98,8 @@ Friend Class Command1Steps
             DialogPosition.RemoveFormFromParent(CurrentCommand.Dialog)
             VALRETIATool.SEApplication.DoIdle()
             VALRETIATool.SEApplication.DoIdle()
-            CType(CurrentCommand.Dialog, frmMain).Close()
-            CType(CurrentCommand.Dialog, frmMain).Dispose()
+            CurrentCommand.Dialog.Close()
+            CurrentCommand.Dialog.Dispose()
             CurrentCommand.Dialog = Nothing
         End If
         TolTabelle.ReleaseObjects()

@@ -167,9 +167,9 @@ Friend Module TolTabelle
 
     ''' <summary>A deviation with its sign, "0" when it rounds to nothing.</summary>
     Private Function Deviation(ByVal Value As Double, ByVal Decimals As Integer) As String
-        Dim Value1 As Double = Math.Round(Value, Decimals, MidpointRounding.AwayFromZero)
-        If Value1 = 0 Then Return "0"
-        Return If(Value1 > 0, "+", "") & Rounded(Value1, Decimals)
+        Dim RoundedValue As Double = Math.Round(Value, Decimals, MidpointRounding.AwayFromZero)
+        If RoundedValue = 0 Then Return "0"
+        Return If(RoundedValue > 0, "+", "") & Rounded(RoundedValue, Decimals)
     End Function
 
     ''' <summary>The text of a dimension's cell, in mm: limits are the value plus each tolerance.</summary>
@@ -295,7 +295,7 @@ Friend Module TolTabelle
     End Function
 
     ''' <summary>The text of a cell, aligned in it with the text padding, in the middle of its height.</summary>
-    Private Function DrawText(ByVal DftSheet As Sheet, ByVal Prefs As TolTablePreferences, ByVal Row As TableRow, ByVal Col As Integer,
+    Private Function DrawText(ByVal DftSheet As Sheet, ByVal Prefs As TolTablePreferences, ByVal Row As TableRow, ByVal ColIndex As Integer,
                               ByVal Align As Alignment, ByVal CellLeft As Double, ByVal CellTop As Double, ByVal CellWidth As Double) As TextBox
         Dim x As Double
         Select Case Align
@@ -305,12 +305,12 @@ Friend Module TolTabelle
                 Align = Alignment.TextHzAlignLeft
                 x = CellLeft + Prefs.RandOffset
         End Select
-        Dim Text As TextBox = DftSheet.TextBoxes.Add(x, CellTop - Row.Height / 2, Row.Texts(Col))
-        Text.HorizontalAlignment = Align
-        Text.Font = Prefs.Schriftart
-        Text.TextSize = Row.TextSize
-        Text.Color = Prefs.Schriftfarbe
-        Return Text
+        Dim Box As TextBox = DftSheet.TextBoxes.Add(x, CellTop - Row.Height / 2, Row.Texts(ColIndex))
+        Box.HorizontalAlignment = Align
+        Box.Font = Prefs.Schriftart
+        Box.TextSize = Row.TextSize
+        Box.Color = Prefs.Schriftfarbe
+        Return Box
     End Function
 
     ''' <summary>Deletes the table's groups (under each of its group names) and the old table layers.</summary>

@@ -273,9 +273,9 @@ Public Class VALRETIATool
         _CommandGroups = Nothing
         _CommandIcons = Nothing
         _CommandStyles = Nothing
-        Dim e As Integer
-        For e = 0 To _Environments.Length - 1
-            _Environments(e).CommandIdxs = Nothing
+        Dim i As Integer
+        For i = 0 To _Environments.Length - 1
+            _Environments(i).CommandIdxs = Nothing
         Next
         _Environments = Nothing
         _Nls = Nothing
@@ -392,26 +392,20 @@ Public Class VALRETIATool
     End Sub
 
     Private Sub GetAppVersion(ByVal Application As SolidEdgeFramework_VALRETIA.Application)
-        Dim v() As String
+        Dim VersionParts() As String
 
         _SolidEdgeVersion = -1
         _SolidEdgeMPack = -1
 
         If Application Is Nothing Then Exit Sub
 
-        v = Application.Version.Split(CType(".", Char))
+        VersionParts = Application.Version.Split("."c)
 
-        If v.Length >= 0 Then
-            Try
-                _SolidEdgeVersion = CType(v(0), Integer)
-            Finally
-            End Try
+        If VersionParts.Length >= 0 Then
+            _SolidEdgeVersion = CType(VersionParts(0), Integer)
         End If
-        If v.Length >= 3 Then
-            Try
-                _SolidEdgeMPack = CType(v(2), Integer)
-            Finally
-            End Try
+        If VersionParts.Length >= 3 Then
+            _SolidEdgeMPack = CType(VersionParts(2), Integer)
         End If
     End Sub
 
@@ -421,13 +415,13 @@ Public Class VALRETIATool
     ''' the part before the first dot counts: "110.0.5" gives 110.
     ''' </summary>
     Private Function CheckSEVersion(ByVal Application As SolidEdgeFramework_VALRETIA.Application, ByVal TestVersion As Integer, ByVal MaxVersion As Integer) As Boolean
-        Dim v() As String
+        Dim VersionParts() As String
         Dim AppVersion As Integer = 0
         CheckSEVersion = False
         If Application Is Nothing Then Exit Function
 
-        v = Application.Version.Split(CType(".", Char))
-        AppVersion = CType(v(0), Integer)
+        VersionParts = Application.Version.Split("."c)
+        AppVersion = CType(VersionParts(0), Integer)
 
         If TestVersion <> Nothing Then
             ' Muss genau einer Version entsprechen. z.B. 100 für Ver 10
@@ -450,9 +444,6 @@ Public Class VALRETIATool
     ''' Falls back to en-US once. Initialize treats an empty returned culture as an error.
     ''' </summary>
     Private Function SetMyLanguage(ByVal Culture As String) As String
-        Dim RC As Integer
-        Dim FoundError As Boolean
-
         _Nls.LangFilePath = ""
         _Nls.AppName = "ClsTab"
         _Nls.LangFilePath = ToolBase.GetLanguageSource(My.Application.Info.DirectoryPath)
@@ -469,17 +460,17 @@ Public Class VALRETIATool
     ''' _IsInitialized False.
     ''' </summary>
     Private Sub ShowLangFileError(ByVal RC As Integer, ByVal Tip As String, ByRef FoundError As Boolean)
-        Dim tx As String = ""
+        Dim Message As String = ""
 
         If RC <> 0 Then
             If RC = 1 Then
-                tx = "Key: " & Tip & " not found"
+                Message = "Key: " & Tip & " not found"
             ElseIf RC = 2 Then
-                tx = "Substitute error: " & Tip
+                Message = "Substitute error: " & Tip
             ElseIf RC = 3 Then
-                tx = "Value error: " & Tip
+                Message = "Value error: " & Tip
             End If
-            MsgBox(tx, MsgBoxStyle.Exclamation, "ClsTab")
+            MsgBox(Message, MsgBoxStyle.Exclamation, "ClsTab")
             FoundError = True
         End If
 

@@ -72,22 +72,21 @@ Public Class VALRETIAToolInfo
     ''' </summary>
     Private Function SetMyLanguage(ByVal Culture As String) As String
         Dim RC As Integer
-        Dim FoundError As Boolean
 
         _Nls.LangFilePath = ""
         _Nls.AppName = "ClsTab"
         _Nls.LangFilePath = ToolBase.GetLanguageSource(My.Application.Info.DirectoryPath)
         _Nls.Language = Culture
-        Dim sc As String = _Nls.Language
+        Dim LoadedCulture As String = _Nls.Language
         If _Nls.LastError <> "" Then
             MsgBox("Language file error: " & _Nls.LastError, MsgBoxStyle.Exclamation, "Tolerance Table")
             If Culture <> "en-US" Then
                 _Nls.Language = "en-US"
                 If _Nls.LastError <> "" Then
                     MsgBox("Language file error: " & _Nls.LastError, MsgBoxStyle.Exclamation, "Tolerance Table")
-                    sc = ""
+                    LoadedCulture = ""
                 Else
-                    sc = "en-US"
+                    LoadedCulture = "en-US"
                 End If
             End If
         End If
@@ -103,24 +102,24 @@ Public Class VALRETIAToolInfo
         End If
 
 
-        Return sc
+        Return LoadedCulture
     End Function
 
     ''' <summary>
     ''' Codes 1 to 3 get their own message. Any nonzero code sets FoundError.
     ''' </summary>
     Private Sub ShowLangFileError(ByVal RC As Integer, ByVal Tip As String, ByRef FoundError As Boolean)
-        Dim tx As String = ""
+        Dim Message As String = ""
 
         If RC <> 0 Then
             If RC = 1 Then
-                tx = "Key: " & Tip & " not found"
+                Message = "Key: " & Tip & " not found"
             ElseIf RC = 2 Then
-                tx = "Substitute error: " & Tip
+                Message = "Substitute error: " & Tip
             ElseIf RC = 3 Then
-                tx = "Value error: " & Tip
+                Message = "Value error: " & Tip
             End If
-            MsgBox(tx, MsgBoxStyle.Exclamation, "Tolerance Table")
+            MsgBox(Message, MsgBoxStyle.Exclamation, "Tolerance Table")
             FoundError = True
         End If
 
