@@ -100,9 +100,7 @@ Friend Class FileSystemModelInfo
     End Sub
 
     Friend Shared Function IsCurrentUser(LastSavingUser As String) As Boolean
-        Dim CurrentUser As String = ""
-
-        CurrentUser = Security.Principal.WindowsIdentity.GetCurrent().Name
+        Dim CurrentUser As String = Security.Principal.WindowsIdentity.GetCurrent().Name
         If CurrentUser.Contains("\") Then
             CurrentUser = CurrentUser.Substring(CurrentUser.LastIndexOf("\") + 1)
         End If

@@ -25,23 +25,22 @@ Friend Module ModelFilter
     ''' Returns True when the type is now in FilterTypes.
     ''' </summary>
     Friend Function ToggleFilterType(TypeName As String) As Boolean
-        Dim isTypeDisplayed As Boolean = False
+        Dim isTypeHidden As Boolean = False
         If FilterTypes.Contains(TypeName) Then
-            isTypeDisplayed = False
+            isTypeHidden = False
             FilterTypes.Remove(TypeName)
         Else
             FilterTypes.Add(TypeName)
-            isTypeDisplayed = True
+            isTypeHidden = True
         End If
-        Return isTypeDisplayed
+        Return isTypeHidden
     End Function
 
     Friend Function FilterThisElement(ByRef ThisElement As BaseModelInfo) As Boolean
         ' With filtering on, any type not in FilterTypes falls through and the function yields
         ' False.
         If FilterOn Then
-            Dim eleTypeName As String = ThisElement.ElementTypeDisplayName
-            If FilterTypes.Contains(eleTypeName) Then
+            If FilterTypes.Contains(ThisElement.ElementTypeDisplayName) Then
                 Return True
             End If
         Else

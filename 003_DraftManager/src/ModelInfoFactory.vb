@@ -23,18 +23,15 @@ Friend Class ModelInfoFactory
     End Sub
 
     Public Function GetModelInfo(ByVal TopDoc As SolidEdgeAssembly_VALRETIA.AssemblyDocument) As BaseModelInfo
-        Dim OccDocInfo = New SolidEdge.Model.OccurrenceDocumentInfo(TopDoc)
-        Return GetTopModelInfo(TryCast(TopDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), OccDocInfo)
+        Return GetTopModelInfo(TryCast(TopDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), New SolidEdge.Model.OccurrenceDocumentInfo(TopDoc))
     End Function
 
     Public Function GetModelInfo(ByVal TopDoc As SolidEdgePart_VALRETIA.PartDocument) As BaseModelInfo
-        Dim OccDocInfo = New SolidEdge.Model.OccurrenceDocumentInfo(TopDoc)
-        Return GetTopModelInfo(TryCast(TopDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), OccDocInfo)
+        Return GetTopModelInfo(TryCast(TopDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), New SolidEdge.Model.OccurrenceDocumentInfo(TopDoc))
     End Function
 
     Public Function GetModelInfo(ByVal TopDoc As SolidEdgePart_VALRETIA.SheetMetalDocument) As BaseModelInfo
-        Dim OccDocInfo = New SolidEdge.Model.OccurrenceDocumentInfo(TopDoc)
-        Return GetTopModelInfo(TryCast(TopDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), OccDocInfo)
+        Return GetTopModelInfo(TryCast(TopDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), New SolidEdge.Model.OccurrenceDocumentInfo(TopDoc))
     End Function
 
     Public Function GetModelInfo(ByVal Occ As SolidEdgeAssembly_VALRETIA.Occurrence, OccNodeInfo As SolidEdge.Model.OccurrenceNodeInfo, DoActivate As Boolean) As BaseModelInfo
