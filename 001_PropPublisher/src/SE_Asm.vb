@@ -698,8 +698,7 @@ Module SE_Asm
 
 
 
-            ' bSumValid is True only when the walk did not stop on an error and no comment was
-            ' set.
+            ' bSumValid is True only when the walk did not stop on an error and no comment was set.
             bSumValid = Not bCheckSum And sMassComment = "" And sSurfaceComment = "" And sVolumeComment = ""
 
 
